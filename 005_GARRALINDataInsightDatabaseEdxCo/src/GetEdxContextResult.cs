@@ -1,0 +1,3 @@
+namespace GARRALIN.DataInsight.Database.Edx.Contracts
+{
+}
