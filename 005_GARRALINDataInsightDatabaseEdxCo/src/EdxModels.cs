@@ -51,6 +51,13 @@ namespace GARRALIN.DataInsight.Database.Edx.Contracts
         Source,
         StartDate,
         Unit,
+        Symbol,
+        FrequencyShort,
+        Description,
+        StartValue,
+        LastValue,
+        LastUpDated,
+        UnitsShort,
     }
 
     /// <summary>

@@ -94,14 +94,16 @@ namespace EViewsEdx
         {
             object v = null;
             int depth = 0;
-            do
+            while (true)
             {
                 JsonTokenType t = ReadToken(ref v);
                 if (t == JsonTokenType.JSON_OBJECT_BEGIN || t == JsonTokenType.JSON_ARRAY_BEGIN) depth++;
                 else if (t == JsonTokenType.JSON_OBJECT_END || t == JsonTokenType.JSON_ARRAY_END) depth--;
                 else if (t == JsonTokenType.JSON_ERROR || t == JsonTokenType.JSON_EOF) return;
-                else if (t == JsonTokenType.JSON_FIELDNAME && depth == 0) continue;
-            } while (depth > 0);
+                // a field name is followed by its value, which is skipped with it
+                else if (t == JsonTokenType.JSON_FIELDNAME) continue;
+                if (depth <= 0) return;
+            }
         }
 
         public void RewindValue()

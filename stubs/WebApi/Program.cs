@@ -7,6 +7,8 @@ using System.Security.Cryptography;
 using System.Security.Cryptography.X509Certificates;
 using Microsoft.AspNetCore.Builder;
 using Microsoft.AspNetCore.Hosting;
+using Microsoft.Extensions.Configuration;
+using Microsoft.Extensions.Logging;
 
 namespace WebApi
 {
@@ -18,8 +20,9 @@ namespace WebApi
         {
             var builder = WebApplication.CreateBuilder(args);
             builder.WebHost.ConfigureKestrel(k => k.ConfigureHttpsDefaults(h => h.ServerCertificate = MakeCertificate()));
+            if (string.IsNullOrEmpty(builder.Configuration["urls"])) builder.WebHost.UseUrls("https://127.0.0.1:5443");
+            builder.Logging.SetMinimumLevel(LogLevel.Warning);
             var app = builder.Build();
-            if (app.Urls.Count == 0) app.Urls.Add("https://127.0.0.1:5443");
             Eia.Map(app);
             Noaa.Map(app);
             Bea.Map(app);
