@@ -162,7 +162,7 @@ Public Class DatabaseManager
     ''' <summary>
     ''' Services are cleared along with the session, so the next session reopens them.
     ''' </summary>
-    Sub Close()
+    Sub Close() Implements IDatabaseManager.Close
         refService = Nothing
         instrumentService = Nothing
         fieldService = Nothing
@@ -624,7 +624,7 @@ Public Class DatabaseManager
         End If
     End Function
 
-    Public Sub AdjustSearchNamePattern(ByRef objectIdPattern As String)
+    Public Sub AdjustSearchNamePattern(ByRef objectIdPattern As String) Implements IDatabaseManager.AdjustSearchNamePattern
         ' No-op
     End Sub
 
@@ -667,7 +667,9 @@ Public Class DatabaseManager
         Return answer
     End Function
 
-    Public Function ConfigurePreferences(server As String, username As String, password As String, ByRef prefs As String) As Boolean
+    Public Function ConfigurePreferences(server As String, username As String, password As String, ByRef prefs As String) As Boolean Implements IDatabaseManager.ConfigurePreferences
+        ' The dialog looks fields up, so the host's server is opened here when no database has been.
+        If session Is Nothing Then OpenDb("", OpenCreateMode.FileOpen, ReadWriteMode.FileReadOnly, server, username, password)
         Dim dlg = New defaultFieldsDialog(Me)
         ' The snapshot is taken before the dialog opens. On any result other than OK, the whole
         ' list is replaced by it.
@@ -865,7 +867,7 @@ Public Class DatabaseManager
     ''' An empty string, or one starting with "{", leaves the current lists alone.
     ''' preferencesInitialized is set even when parsing returned False.
     ''' </summary>
-    Public Sub SetPreferences(prefs As String)
+    Public Sub SetPreferences(prefs As String) Implements IDatabaseManager.SetPreferences
         ' if the "prefs" string starts with a "{" it is not treated as a preference list
         If Len(prefs) > 0 And Not prefs.StartsWith("{") Then
             SetAttributePreferencesFromString(prefs, False)
@@ -873,11 +875,11 @@ Public Class DatabaseManager
         End If
     End Sub
 
-    Public Function CopyDb(srcDatabaseId As String, destDatabaseId As String, server As String, username As String, password As String, overwrite As Boolean) As Boolean
+    Public Function CopyDb(srcDatabaseId As String, destDatabaseId As String, server As String, username As String, password As String, overwrite As Boolean) As Boolean Implements IDatabaseManager.CopyDb
         Return False
     End Function
 
-    Public Function DeleteDb(databaseId As String, server As String, username As String, password As String) As Boolean
+    Public Function DeleteDb(databaseId As String, server As String, username As String, password As String) As Boolean Implements IDatabaseManager.DeleteDb
         Return False
     End Function
     Public Sub ParseClientInfo(ByRef appName As String, ByRef appVersion As Double, ByRef buildDate As Date, clientInfo As String)
@@ -916,7 +918,7 @@ Public Class DatabaseManager
         End If
     End Sub
 
-    Public Function GetAttributes(clientInfo As String) As Object
+    Public Function GetAttributes(clientInfo As String) As Object Implements IDatabaseManager.GetAttributes
         Dim appName As String = Nothing
         Dim appVersion As Double = 0
         Dim appBuildDate As Date = Nothing
@@ -951,7 +953,7 @@ Public Class DatabaseManager
     ''' <summary>
     ''' Each yellow key is followed by a line feed, including the last, in yellowKeys order.
     ''' </summary>
-    Public Function GetDatabaseIds(server As String, username As String, password As String) As Object
+    Public Function GetDatabaseIds(server As String, username As String, password As String) As Object Implements IDatabaseManager.GetDatabaseIds
         Dim dblist As String
         FillYellowKeys()
         dblist = ""
@@ -961,7 +963,7 @@ Public Class DatabaseManager
         GetDatabaseIds = dblist
     End Function
 
-    Public Function OpenDb(databaseId As String, oc_mode As OpenCreateMode, rw_mode As ReadWriteMode, server As String, username As String, password As String) As IDatabase
+    Public Function OpenDb(databaseId As String, oc_mode As OpenCreateMode, rw_mode As ReadWriteMode, server As String, username As String, password As String) As IDatabase Implements IDatabaseManager.OpenDb
         Dim bloomServer As String
         Dim bloomPort As Integer
         Dim colon As Integer
@@ -989,7 +991,7 @@ Public Class DatabaseManager
     ''' "security" when there is no field, with the yellow key dropped. "IBM US Equity PX_LAST"
     ''' becomes "IBM US PX_LAST". The function always returns False.
     ''' </summary>
-    Public Function ProposeName(ByRef objectId As String, destFormat As DbFormat, destFreqInfo As String) As Boolean
+    Public Function ProposeName(ByRef objectId As String, destFormat As DbFormat, destFreqInfo As String) As Boolean Implements IDatabaseManager.ProposeName
         If destFormat <> 0 AndAlso (destFormat = DbFormat.EViewsDatabase Or destFormat = DbFormat.EViewsWorkfile) Then
             Dim securityName As String = Nothing
             Dim yellowKeyName As String = Nothing
@@ -1006,7 +1008,7 @@ Public Class DatabaseManager
         Return False
     End Function
 
-    Public Function RenameDb(srcDatabaseId As String, destDatabaseId As String, server As String, username As String, password As String) As Boolean
+    Public Function RenameDb(srcDatabaseId As String, destDatabaseId As String, server As String, username As String, password As String) As Boolean Implements IDatabaseManager.RenameDb
         Return False
     End Function
 
@@ -1049,7 +1051,7 @@ Public Class DatabaseManager
 
                 If ev.Type = [Event].EventType.RESPONSE Or ev.Type = [Event].EventType.PARTIAL_RESPONSE Then
                     ' For each message in the event...
-                    For Each msg As Message In ev
+                    For Each msg As Bloomberglp.Blpapi.Message In ev
 
 
                         If (msg.HasElement("fieldSearchError")) Then
@@ -1173,7 +1175,7 @@ Public Class DatabaseManager
             End If
             If ev.Type = [Event].EventType.RESPONSE Or ev.Type = [Event].EventType.PARTIAL_RESPONSE Then
                 ' For each message in the event...
-                For Each msg As Message In ev
+                For Each msg As Bloomberglp.Blpapi.Message In ev
                     If msg.HasElement("fieldSearchError") Then
                         Dim fieldSearchError = msg.GetElement("fieldSearchError")
                         ProcessError(fieldSearchError, "response", "")
