@@ -690,10 +690,9 @@ endOfCategories:
                     Exit Function
                 End If
                 Dim dateformat As System.Globalization.CultureInfo = System.Globalization.CultureInfo.InvariantCulture
-                ' "hh" only accepts hours 01-12 and needs no AM/PM marker in the second pattern,
-                ' so the "HH" pattern is what matches afternoon times in the ISO form. A value
+                ' The "HH" pattern comes before the "hh" one, which would read 12:05 as 00:05. A value
                 ' matching none of the three patterns throws FormatException out of ReadSeries.
-                Dim fmt() As String = {"dd-MMM-yy hh.mm.ss tt", "yyyy-MM-ddThh:mm:sszzz", "yyyy-MM-ddTHH:mm:sszzz"}
+                Dim fmt() As String = {"dd-MMM-yy hh.mm.ss tt", "yyyy-MM-ddTHH:mm:sszzz", "yyyy-MM-ddThh:mm:sszzz"}
                 ilastupdate = Date.ParseExact(val, fmt, dateformat, System.Globalization.DateTimeStyles.None)
 
                 seriesAttributeBufferNames(i) = "last_update"
@@ -2382,6 +2381,8 @@ endOfCategories:
                     Loop
                     ReDim Preserve content(nread - 1)
                 End If
+                ' Closing the reply frees its connection; unclosed replies use up the connection limit.
+                istrm.Close()
                 Dim newcache As URLCacheElem = New URLCacheElem(content)
                 URLCache.Add(url, newcache)
                 FetchUrl = True

@@ -114,7 +114,7 @@ Public Class FileDatabase
         Return New CategoryBrowserControl(Me, browserStartupCategory, False)
     End Function
 
-    Public Sub PrepareBrowserSelection(ByVal selectedIds() As String) Implements EViewsEdx.IDatabase.PrepareBrowserSelection
+    Public Sub PrepareBrowserSelection(ByVal selectedIds() As String)
         ' The browser selection is read back through SearchNext, using the same enumerator as an
         ' attribute search.
         searchEnumerator = parser.GetSelectedSeriesEnumerator(selectedIds)
@@ -176,11 +176,11 @@ Public Class FileDatabase
     Public Sub DownloadCategoryContent(ByVal id As Integer) Implements CategoryBrowserControl.ICategorySource.DownloadCategoryContent
     End Sub
 
-    Public Sub SearchBy(ByVal vSearchTerm As String, ByVal vKeywords As String, ByVal pageNumber As Integer, ByRef pageCount As Integer, ByRef seriesObjects As Collections.Hashtable, ByRef totalResults As Integer) Implements EViewsEdx.IDatabase.SearchBy
+    Public Sub SearchBy(ByVal vSearchTerm As String, ByVal vKeywords As String, ByVal pageNumber As Integer, ByRef pageCount As Integer, ByRef seriesObjects As Collections.Hashtable, ByRef totalResults As Integer)
         Throw New NotImplementedException()
     End Sub
 
-    Public Function GetApiKeyFromSourceDb() As String Implements EViewsEdx.IDatabase.GetApiKeyFromSourceDb
+    Public Function GetApiKeyFromSourceDb() As String
         Throw New NotImplementedException()
     End Function
 

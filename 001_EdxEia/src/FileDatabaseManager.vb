@@ -6,7 +6,7 @@ Imports EViewsEdx.DbFormat
 ''' The ProgId is the name under which COM creates the manager. ClassInterfaceType.None exposes only
 ''' the implemented interfaces.
 ''' </summary>
-<Runtime.InteropServices.ProgId(myProgId), _
+<Runtime.InteropServices.ProgId(FileDatabaseManager.myProgId), _
  Runtime.InteropServices.ClassInterface(Runtime.InteropServices.ClassInterfaceType.None), _
  Runtime.InteropServices.ComVisible(True)> _
 Public Class FileDatabaseManager

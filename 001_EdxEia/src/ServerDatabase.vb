@@ -86,7 +86,7 @@ Public Class ServerDatabase
                 Dim sortString As String = "&sort[0][column]=period&sort[0][direction]=desc"
                 url = GetUrlStringFromId(objectId, routeData) & sortString
             Else
-                url = "https://api.eia.gov/v2/seriesid/" & StrConv(objectId, VbStrConv.Uppercase) & "?api_key=" & mAPIKey & "&sort[0][column]=period&sort[0][direction]=desc"
+                url = "https://" & serverUrl & "/seriesid/" & StrConv(objectId, VbStrConv.Uppercase) & "?api_key=" & mAPIKey & "&sort[0][column]=period&sort[0][direction]=desc"
             End If
         End If
 
@@ -210,7 +210,7 @@ Public Class ServerDatabase
                 Dim sortString As String = "&sort[0][column]=period&sort[0][direction]=desc"
                 url = GetUrlStringFromId(objectId, routeData) & sortString
             Else
-                url = "https://api.eia.gov/v2/seriesid/" & StrConv(objectId, VbStrConv.Uppercase) & "?api_key=" & mAPIKey & "&sort[0][column]=period&sort[0][direction]=desc"
+                url = "https://" & serverUrl & "/seriesid/" & StrConv(objectId, VbStrConv.Uppercase) & "?api_key=" & mAPIKey & "&sort[0][column]=period&sort[0][direction]=desc"
             End If
         End If
         Dim data As Byte() = Nothing
@@ -294,16 +294,14 @@ Public Class ServerDatabase
         End If
     End Function
 
-    Public Sub PrepareBrowserSelection(ByVal selectedIds As String()) _
-                Implements EViewsEdx.IDatabase.PrepareBrowserSelection
+    Public Sub PrepareBrowserSelection(ByVal selectedIds As String())
         searchEnumerator = parser.GetSelectedSeriesEnumerator(selectedIds)
     End Sub
 
     ''' <summary>
     ''' Keys become object ids and values must be EiaSeriesInfo, as SearchNext reads them.
     ''' </summary>
-    Public Sub PrepareBrowserSelectionV2(selectedSeries As Hashtable) _
-                Implements EViewsEdx.IDatabase.PrepareBrowserSelectionV2
+    Public Sub PrepareBrowserSelectionV2(selectedSeries As Hashtable)
         Dim oSelectedSeries As IDictionaryEnumerator = selectedSeries.GetEnumerator
         searchEnumerator = selectedSeries.GetEnumerator
     End Sub
@@ -353,7 +351,7 @@ Public Class ServerDatabase
         Return Nothing
     End Function
 
-    Public Sub SaveStartupCategory(ByVal categoryId As Integer)
+    Public Sub SaveStartupCategory(ByVal categoryId As Integer) Implements CategoryBrowserControl.ICategorySource.SaveStartupCategory
         browserStartupCategory = categoryId
     End Sub
 

@@ -218,8 +218,7 @@ Public Class ServerDatabaseManager
     ''' fallback also fails.
     ''' </summary>
     Public Function SetProxyServer(ByRef opts As Hashtable,
-                                   ByVal useSSL As Boolean, ByVal ignoreProxyPac As Boolean) As Object _
-                Implements EViewsEdx.IDatabaseManager.SetProxyServer
+                                   ByVal useSSL As Boolean, ByVal ignoreProxyPac As Boolean) As Object
         Dim didFallback As Boolean = False
         Dim proxyPac As String = If(ignoreProxyPac, Nothing, opts("proxypac"))
         If proxyPac IsNot Nothing Or
@@ -287,8 +286,7 @@ Public Class ServerDatabaseManager
         End If
     End Function
 
-    Public Function GetApiKey() As Object _
-            Implements EViewsEdx.IDatabaseManager.GetApiKey
+    Public Function GetApiKey() As Object
         Return defaultApiKey
     End Function
 

@@ -307,18 +307,18 @@ Public Class ucSelectSeries
     End Sub
 
     ''' <summary>
-    ''' Builds the drag keys for the selected rows and starts a copy drag when the parent returns
+    ''' While a button is held, builds the drag keys for the selected rows and starts a copy drag when the parent returns
     ''' data.
     ''' </summary>
     Private Sub SeriesGridView_MouseMove(sender As Object, e As MouseEventArgs) Handles SeriesGridView.MouseMove
 
-        If SeriesGridView.AllowMultiRowDrag Then
+        If SeriesGridView.AllowMultiRowDrag AndAlso e.Button <> MouseButtons.None Then
             Dim selectedHT As New Hashtable
             Dim selectstring As String = mRoutesSelected.Replace("->", "!")   ' new
             selectstring = selectstring.Replace(" ", "") ' new
 
             Dim colcount As Integer
-            colcount = mds.Tables(0).Columns.Count
+            colcount = SeriesGridView.Columns.Count
 
             Me.Cursor = Cursors.WaitCursor
             Application.DoEvents()
@@ -335,19 +335,18 @@ Public Class ucSelectSeries
                     sinfo.description = ""
                     Dim colIndex As Integer = 0
                     Dim retstr As String
-                    retstr = selectstring + "." + sinfo.freq + "."
+                    retstr = selectstring + "__"
                     Dim filterList As New List(Of String)
                     Dim dfList As New List(Of String)
                     For Each col As DataGridViewCell In row.Cells
-                        For Each df In mRouteFilters.dataFiltersList
-                            If df.Key.Equals(SeriesGridView.Columns(colIndex).HeaderText) Then
-                                dfList.Add(SeriesGridView.Columns(colIndex).HeaderText)
-                            End If
-                        Next
+                        ' The row's data type is its DataType cell, as in SelectSeries.
+                        If SeriesGridView.Columns(colIndex).HeaderText = "DataType" Then
+                            dfList.Add(col.Value.ToString)
+                        End If
 
                         For Each df In mRouteFilters.facetList
                             If df.id.Equals(SeriesGridView.Columns(colIndex).HeaderText) Then
-                                filterList.Add(SeriesGridView.Columns(colIndex).HeaderText + "=" + col.Value.ToString)
+                                filterList.Add(SeriesGridView.Columns(colIndex).HeaderText + "=" + Replace(col.Value.ToString, "_", "^"))
 
                             End If
                         Next
@@ -360,10 +359,9 @@ Public Class ucSelectSeries
                         datatype = dataf
 
                         Dim serieskey As String
-                        ' Drag keys put frequency and data type before the filters, for example
-                        ' "elec!retail.M.price__sectorid=RES", and add one key for each data
-                        ' filter column found in the row.
-                        serieskey = retstr + datatype + "__" + String.Join("_", filterList.ToArray)
+                        ' Drag keys are built like the export keys, for example
+                        ' "elec!retail__sectorid=RES.price.M".
+                        serieskey = retstr + String.Join("_", filterList.ToArray) + "." + datatype + "." + sinfo.freq
                         selectedHT.Add(serieskey, sinfo)
                     Next
                 Next
@@ -384,7 +382,7 @@ Public Class ucSelectSeries
                     Dim data As Object = .SendMessage(msg, Nothing)
                     If data IsNot Nothing Then
                         Dim buffer As Byte() = CType(data, Byte())
-                        Dim do1 As New DataObject()
+                        Dim do1 As New System.Windows.Forms.DataObject()
                         ' The drop target reads the bytes under the format name
                         ' "EViewsEdxBrowserSelection".
                         do1.SetData("EViewsEdxBrowserSelection", New MemoryStream(buffer))
