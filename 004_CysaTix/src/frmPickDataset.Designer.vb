@@ -99,7 +99,7 @@ Partial Class frmPickDataset
         Me.TableLayoutPanel2.ColumnCount = 2
         Me.TableLayoutPanel2.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100.0!))
         Me.TableLayoutPanel2.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Absolute, 120.0!))
-        Me.TableLayoutPanel2.Controls.Add(Me.ApplyFilter, 0, 1)
+        Me.TableLayoutPanel2.Controls.Add(Me.ApplyFilter, 1, 1)
         Me.TableLayoutPanel2.Controls.Add(Me.FilterByLbl, 0, 0)
         Me.TableLayoutPanel2.Controls.Add(Me.FilterTB, 0, 1)
         Me.TableLayoutPanel2.Dock = System.Windows.Forms.DockStyle.Bottom

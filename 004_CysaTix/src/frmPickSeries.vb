@@ -233,6 +233,8 @@ Public Class frmPickSeries
                 prevForm = kvp.Value
                 prevForm.Size = Me.Size
                 prevForm.Show()
+                ' Under Mono the form comes back disabled while this dialog's loop is still running.
+                prevForm.Enabled = True
                 Exit For
             End If
         Next
@@ -242,6 +244,8 @@ Public Class frmPickSeries
                     prevForm = kvp.Value
                     prevForm.Size = Me.Size
                     prevForm.Show()
+                    ' Under Mono the form comes back disabled while this dialog's loop is still running.
+                    prevForm.Enabled = True
                     Exit For
                 End If
             Next
@@ -357,6 +361,10 @@ Public Class frmPickSeries
         Dim dView As DataView = New DataView(mds.Tables(0))
         dView.RowFilter = String.Join(" Or ", filtersList.ToArray())
         SeriesDataGridView.DataSource = dView
+        ' A new data source regenerates the columns, so the settings Load made are made again.
+        Me.SeriesDataGridView.Columns("MyCheck").HeaderText = "  "
+        Me.SeriesDataGridView.Columns("MyCheck").Frozen = True
+        Me.SeriesDataGridView.Columns("Series_Name").Visible = False
         If (FilterTB.TextLength > 0) Then
             TotalFoundLabel.Text = SeriesDataGridView.RowCount & " item(s) found"
         Else
