@@ -1,4 +1,4 @@
-Module clsUtil
+Public Module clsUtil
 
     ''' <summary>
     ''' Irregular plurals are matched case-insensitively. Every other name keeps its own casing and

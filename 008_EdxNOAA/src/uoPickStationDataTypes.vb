@@ -530,13 +530,14 @@ Public Class uoPickStationDataTypes
 
     Private Sub StationsDataGridView_CellBeginEdit(sender As Object, e As DataGridViewCellCancelEventArgs) Handles StationsDataGridView.CellBeginEdit
         ' When the clicked row was part of the saved selection, the selection is restored and
-        ' every selected row gets the clicked row's inverted value.
+        ' every other selected row gets the clicked row's inverted value; the grid toggles the clicked
+        ' row itself.
         If e.RowIndex <> -1 AndAlso mSelectedRows.Contains(e.RowIndex) Then
             For Each it As DataGridViewRow In mSelectedRows
                 it.Selected = True
             Next
             Dim newval As Boolean = Not StationsDataGridView.Rows(e.RowIndex).Cells(0).Value
-            ToggleCheckbox(newval, -1)
+            ToggleCheckbox(newval, e.RowIndex)
         End If
 
         UpdateLabel()

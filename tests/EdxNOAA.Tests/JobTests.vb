@@ -1,0 +1,109 @@
+Imports System.Runtime.InteropServices
+
+''' <summary>
+''' Each job as the host and the pickers run it, against the local server.
+''' </summary>
+Public Class JobTests
+
+    <Fact>
+    Public Sub HostReadsADailySeriesInYearChunks()
+        Dim db = OpenDb(New NOAADatabaseMgr)
+        Dim attr As Object = Nothing, vals As Object = Nothing, ids As Object = Nothing
+        db.ReadObject("GHCND:USW00003812.TMAX.GHCND.20220101.20230215", "", attr, vals, ids)
+        Assert.Equal(365 + 46, vals.Length)
+        Assert.Equal("2022-01-01", ids(0))
+        Assert.Equal("2023-02-15", ids(ids.Length - 1))
+        Assert.Equal("D", AttrOf(attr, "freq"))
+        Assert.Contains("ASHEVILLE REGIONAL AIRPORT", CStr(AttrOf(attr, "description")))
+    End Sub
+
+    <Fact>
+    Public Sub BrowserSelectionReachesTheHostThroughSearchNext()
+        Dim db = OpenDb(New NOAADatabaseMgr)
+        Dim attrNames As String = ""
+        Dim browser As BrowserControl = db.SearchByBrowser(Nothing, attrNames)
+        Dim ct As New Threading.CancellationToken
+        Dim datasets As Hashtable = uoSearchPanel.ParseDatasets(NOAADownloader.DownloadData(BaseUrl() & "/datasets", Token, ct, ""))
+        datasets("GSOM")("startdate") = "2014-05-02"
+        datasets("GSOM")("enddate") = "2024-05-01"
+        Dim sel As New Dictionary(Of String, SeriesAttributes)
+        For Each id In {"GHCND:USW00094728.PRCP.GSOM.20140502", "GHCND:USW00023174.TAVG.GSOM.20140502.20200101"}
+            sel.Add(id, New SeriesAttributes With {.datasetId = "GSOM", .seriesId = id})
+        Next
+        browser.PrepareCurrentSelection(sel, datasets)
+
+        Dim found As New Dictionary(Of String, Object)
+        Dim objectId As String = Nothing, attr As Object = Nothing
+        While db.SearchNext(objectId, attr)
+            found.Add(objectId, attr)
+        End While
+        Assert.Equal(sel.Keys.OrderBy(Function(k) k), found.Keys.OrderBy(Function(k) k))
+        Assert.Equal("2024-05-01", AttrOf(found("GHCND:USW00094728.PRCP.GSOM.20140502"), "end"))
+        Assert.Equal("M", AttrOf(found("GHCND:USW00023174.TAVG.GSOM.20140502.20200101"), "freq"))
+    End Sub
+
+    <Fact>
+    Public Sub LocationFilterJobFetchesEveryPage()
+        Dim pages As New Hashtable
+        Dim urls = {1, 1001, 2001}.Select(Function(o) BaseUrl() & "/locations?sortfield=name&sortorder=asc&limit=1000&offset=" & o &
+                                              "&locationcategoryid=ZIP&datasetid=GHCND").ToList()
+        Dim parser As New clsJsonResponseReader(Prefs())
+        Dim job As New jobDownloadLocationData(pages, urls.Count, "t", urls, "ZIP", "288", Token, parser)
+        job.DownloadTask(Nothing)
+        Assert.Equal("", job.GetErrorMsg())
+        Dim names As New Hashtable
+        For Each page As String In pages.Values
+            parser.ParseResultsArrayResponse(page, names)
+        Next
+        Assert.Equal(2895, names.Count)
+        Assert.Equal("Asheville, NC 28801", names("ZIP:28801"))
+    End Sub
+
+    <Fact>
+    Public Sub DataTypesJobTellsWhereEachTypeIsAvailable()
+        Dim types As New Hashtable
+        Dim prefs = Server.Prefs()
+        Dim job As New jobDownloadStationDataTypes(types, 2, "t", "ZIP", New clsJsonResponseReader(prefs), prefs, "GHCND",
+                                                   New List(Of String) From {"locationid=ZIP:28732", "locationid=ZIP:28801"}, Token)
+        job.DownloadTask(Nothing)
+        Assert.Equal({"ZIP:28732"}, CType(types("AWND"), dataTypeInfo).datatypeNotes)
+        Assert.Equal(2, CType(types("TMAX"), dataTypeInfo).datatypeNotes.Count)
+        Assert.Equal("Maximum temperature", CType(types("TMAX"), dataTypeInfo).datatypeName)
+    End Sub
+
+    <Fact>
+    Public Sub StationsJobPagesThroughAllStationsOfAState()
+        Dim pairs As New Collection
+        Dim prefs = Server.Prefs()
+        Dim types As New Hashtable
+        For Each t In {"PRCP", "SNOW"}
+            types(t) = New dataTypeInfo With {.datatypeName = t, .datatypeNotes = New List(Of String) From {"FIPS:36"}}
+        Next
+        Dim url = prefs.ServerURL & "/stations?limit=1000&locationid=FIPS:36&datatypeid=PRCP&datatypeid=SNOW&datasetid=GHCND"
+        Dim job As New jobDownloadStationData(pairs, 1, "t", "ST", New clsJsonResponseReader(prefs), prefs, "GHCND",
+                                              New List(Of KeyValuePair(Of String, String)), New List(Of String) From {url}, Token, types)
+        job.DownloadTask(Nothing)
+        Assert.Equal("", job.GetErrorMsg())
+        Assert.Equal(2 * 1500, pairs.Count)
+        Assert.True(pairs.Contains("GHCND:USW00094728_SNOW"))
+        Assert.False(pairs.Contains("GHCND:USW00094789_SNOW"))
+        Assert.Equal("FIPS:36", CType(pairs("GHCND:USW00094728_PRCP"), jobDownloadStationData.CollInfo).LocationID)
+    End Sub
+
+    <Fact>
+    Public Sub ErrorsReachTheHostAsComExceptions()
+        Dim mgr As New NOAADatabaseMgr
+        Assert.Throws(Of COMException)(Function() mgr.OpenDb("NOAA", EViewsEdx.OpenCreateMode.FileOpen,
+                                                             EViewsEdx.ReadWriteMode.FileReadOnly, BaseUrl(), "", ""))
+        Dim db = OpenDb(mgr)
+        Dim attr As Object = Nothing, vals As Object = Nothing, ids As Object = Nothing
+        Dim ex = Assert.Throws(Of COMException)(Sub() db.ReadObject("GHCND:NOPE0001.TMAX.GHCND.20200101", "", attr, vals, ids))
+        Assert.Contains("unknown station", ex.Message)
+        ex = Assert.Throws(Of COMException)(Sub() db.ReadObject("GHCND:USC00310301.TMAX.GHCND.20120101.20121231", "", attr, vals, ids))
+        Assert.Contains("no data", ex.Message)
+        mgr.SetPreferences("ApiKey:wrong")
+        ex = Assert.Throws(Of COMException)(Sub() db.ReadObject("GHCND:USW00094728.TMAX.GHCND.20240101", "", attr, vals, ids))
+        Assert.Contains("Invalid token", ex.Message)
+    End Sub
+
+End Class
