@@ -1,5 +1,8 @@
 Imports System.Runtime.InteropServices
 
+' The browser tests make WinForms controls, which Mono does not share across parallel test threads.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Each job as the host and the pickers run it, against the local server.
 ''' </summary>
