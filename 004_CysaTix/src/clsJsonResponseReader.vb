@@ -21,21 +21,7 @@ Public Class clsJsonResponseReader
     Public Function DownloadData(ByVal owner As IWin32Window, ByVal vsURL As String, ByRef rsErrMsg As String,
                                  ByVal vsWhat As String, ByRef rsInfo As String,
                                  Optional ByVal vbShowWait As Boolean = True) As String
-        If Not vbShowWait Then
-            Dim token As New Threading.CancellationToken
-            Return NOAADownloader.DownloadData(vsURL, mPrefs.APIKey, token, rsErrMsg)
-        End If
-        Dim frm As New frmWait(vsWhat, vsURL, mPrefs.APIKey)
-        frm.StartPosition = FormStartPosition.CenterParent
-        Dim rc As DialogResult = frm.ShowDialog(owner)
-        If rc = DialogResult.Cancel Then
-            Return "User cancelled"
-        End If
-        If frm.GetErrorMsg().Length > 0 Then
-            rsErrMsg = frm.GetErrorMsg()
-            Return ""
-        End If
-        Return frm.GetContent()
+        Return EdxNOAA.clsJsonResponseReader.DownloadWithKey(owner, vsURL, mPrefs.APIKey, rsErrMsg, vsWhat, vbShowWait)
     End Function
 
     Private Shared Function Field(ByVal obj As JToken, ByVal name As String) As JToken

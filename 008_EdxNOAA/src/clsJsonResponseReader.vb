@@ -24,11 +24,21 @@ Public Class clsJsonResponseReader
     Public Function DownloadData(ByVal owner As IWin32Window, ByVal vsURL As String, ByRef rsErrMsg As String,
                                  ByVal vsWhat As String, ByRef rsErrorNum As String,
                                  Optional ByVal vbShowWait As Boolean = True) As String
+        Return DownloadWithKey(owner, vsURL, GetRegistrationKey(), rsErrMsg, vsWhat, vbShowWait)
+    End Function
+
+    ''' <summary>
+    ''' The download behind every reader's DownloadData, part 004's included: vsKey goes with the
+    ''' request as its token.
+    ''' </summary>
+    Public Shared Function DownloadWithKey(ByVal owner As IWin32Window, ByVal vsURL As String, ByVal vsKey As String,
+                                        ByRef rsErrMsg As String, ByVal vsWhat As String,
+                                        ByVal vbShowWait As Boolean) As String
         If Not vbShowWait Then
             Dim token As New Threading.CancellationToken
-            Return NOAADownloader.DownloadData(vsURL, GetRegistrationKey(), token, rsErrMsg)
+            Return NOAADownloader.DownloadData(vsURL, vsKey, token, rsErrMsg)
         End If
-        Dim frm As New frmWait(vsWhat, vsURL, GetRegistrationKey())
+        Dim frm As New frmWait(vsWhat, vsURL, vsKey)
         frm.StartPosition = FormStartPosition.CenterParent
         Dim rc As DialogResult = frm.ShowDialog(owner)
         If rc = DialogResult.Cancel Then
