@@ -231,8 +231,10 @@ Public Class ucSelectRoutes
         mCurrentRouteFacets.Clear()
 
         If cbName.Equals("RouteCB1") Then
-            ' A new level-1 choice removes the level-2 and level-3 combos, so no child list from
-            ' the old route stays on screen.
+            ' A new level-1 choice removes the level-2 and level-3 combos and their choices, so
+            ' nothing from the old route stays on screen or in the URLs.
+            mLastSelectedRoute2 = ""
+            mLastSelectedRoute3 = ""
             Dim PanelToDelete As Panel = CType(RoutesPanel.Controls("PanelNo2"), Panel)
             If Not PanelToDelete Is Nothing Then
                 Dim cbToDelete As ComboBox = CType(PanelToDelete.Controls("RouteCB2"), ComboBox)
@@ -264,6 +266,7 @@ Public Class ucSelectRoutes
                 BrowseAPILink.Enabled = True
             End If
         ElseIf cbName.Equals("RouteCB2") Then
+            mLastSelectedRoute3 = ""
             Dim PanelToDelete As Panel = CType(RoutesPanel.Controls("PanelNo3"), Panel)
             If Not PanelToDelete Is Nothing Then
                 Dim cbToDelete As ComboBox = CType(PanelToDelete.Controls("RouteCB3"), ComboBox)

@@ -162,6 +162,36 @@ Public Class WebJobTests
     End Sub
 
     <Fact>
+    Public Sub V2NewRouteChoiceForgetsTheOldLowerLevels()
+        Dim host As New Host With {.Db = Open(Manager(True), True)}
+        Dim attrNames As String = Nothing
+        Dim ctl As EdxEia.BrowseControl = host.Db.SearchByBrowser(Nothing, attrNames)
+        Using f As New Form With {.ClientSize = ctl.Size}
+            f.Controls.Add(ctl)
+            f.Show()
+            Assert.True(PumpUntil(Function() ctl.Controls.Find("RouteCB1", True).Any()))
+            Find(Of ComboBox)(ctl, "RouteCB1").SelectedItem = "Petroleum (petroleum)"
+            Find(Of ComboBox)(ctl, "RouteCB2").SelectedItem = "Prices (pri)"
+            Find(Of ComboBox)(ctl, "RouteCB3").SelectedItem = "Spot prices (spt)"
+            Find(Of ComboBox)(ctl, "RouteCB1").SelectedItem = "Electricity (electricity)"
+            Find(Of ComboBox)(ctl, "RouteCB2").SelectedItem = "Retail sales of electricity (retail-sales)"
+            Find(Of ComboBox)(ctl, "FreqCB").SelectedItem = "annual"
+            Find(Of CheckedListBox)(ctl, "DataTypesCheckedLB").SetItemChecked(0, True)
+            Dim values As String() = Nothing
+            WhenShown(Of EdxEia.SelectFiltersByFacet)(Sub(d)
+                                                          Dim vals As CheckedListBox = Find(Of CheckedListBox)(d, "FacetValuesCheckedListBox")
+                                                          PumpUntil(Function() vals.Items.Count = 3, 5000)
+                                                          values = vals.Items.Cast(Of String)().ToArray()
+                                                          Find(Of Button)(d, "CancelBtn").PerformClick()
+                                                      End Sub)
+            Find(Of FlowLayoutPanel)(ctl, "FacetsFlowLayoutPanel").Controls.OfType(Of CheckBox)().First(Function(c) c.Text = "Sector (sectorid)").CheckState = CheckState.Checked
+            Assert.Equal({"commercial (COM)", "industrial (IND)", "residential (RES)"}, values)
+            Find(Of Button)(ctl, "NextBtn").PerformClick()
+            Assert.True(PumpUntil(Function() ctl.Controls.Find("SeriesGridView", True).OfType(Of DataGridView)().Any(Function(g) g.Rows.Count = 9)))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub V2ReadsAPlainSeriesId()
         Dim db As IDatabase = Open(Manager(True), True)
         Dim attr As Object = Nothing, vals As Object = Nothing, ids As Object = Nothing
