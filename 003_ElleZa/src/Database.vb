@@ -640,8 +640,13 @@ Public Class Database
     Dim srcStartDate As Date = Nothing
     Dim srcEndDate As Date = Nothing
     Dim fieldVal As Object = Nothing
+    Dim sym As String = Nothing
+    Dim series As String = Nothing
+    Dim fieldid As String = Nothing
+    Dim [overrides] As System.Collections.Hashtable = Nothing
 
-    index = ReadObjectAttributesCore(srcFreq, srcStartDate, srcEndDate, objectId, destFreqInfo, attr, Nothing, fieldVal, False)
+    ' As in ReadObject, the id gets its default sector before the core reads the sector's fields.
+    index = ReadObjectAttributesCore(srcFreq, srcStartDate, srcEndDate, manager.ParseObjectId(sym, series, fieldid, [overrides], objectId, databaseId), destFreqInfo, attr, fieldid, fieldVal, False)
 
     ' freq, start and end are appended from the row count returned by the core call. The start is
     ' added only when later than 1800-01-01, and end only together with start.

@@ -153,6 +153,16 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Sub ReadAttributesOfAnIdWithoutItsSectorWord()
+        Dim db = Open(Manager(), "Index")
+        Dim bare As Object = Nothing, full As Object = Nothing
+        db.ReadObjectAttributes("CPI YOY", "", bare)
+        db.ReadObjectAttributes("CPI YOY Index", "", full)
+        Assert.Equal("MONTHLY", Lookup(bare, "freq"))
+        Assert.Equal(full, bare)
+    End Sub
+
+    <Fact>
     Sub BrowseThenSearchNext()
         Dim db = Open(Manager(), "Equity")
         Dim shown As String() = Nothing
