@@ -94,7 +94,8 @@ Public Class BEADatabase
 
     Public Sub SearchByAttributes(ByVal searchExpression As String, ByVal attrNames As String) _
                 Implements EViewsEdx.IDatabase.SearchByAttributes
-        ' The search lists the last selection made in the browser.
+        ' The search lists the last browser selection again, unless SearchNext has already
+        ' handed on all of it and dropped it.
         searchIndex = 0
     End Sub
 

@@ -172,6 +172,7 @@ Public Class frmPickDataset
             My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\CysaTix", "LastDatasetID", clsUtil.myCStr(mdsInfo.dsName))
 
             mfrmParent.frmDict.Add(dsp.Name, dsp)
+            AddHandler dsp.FormClosed, AddressOf mfrmParent.EndPickers
 
             dsp.StartPosition = FormStartPosition.CenterParent
             dsp.Size = Me.Size

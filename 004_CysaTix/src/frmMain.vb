@@ -40,8 +40,9 @@ Public Class frmMain
     ''' <summary>
     ''' A picker hides itself when it opens the next one or goes back; under Mono a hidden dialog
     ''' keeps its loop running, so each picker's dialog is ended here for ShowDialog to return.
+    ''' Closing any picker's window ends them all, with nothing selected.
     ''' </summary>
-    Private Sub EndPickers()
+    Public Sub EndPickers()
         For Each frm In Application.OpenForms.OfType(Of Form)().ToList()
             If frm.Modal AndAlso (TypeOf frm Is frmPickDataset OrElse TypeOf frm Is frmPickDatasetParameters OrElse TypeOf frm Is frmPickSeries) Then
                 frm.DialogResult = DialogResult.Cancel

@@ -137,6 +137,7 @@ Public Class frmPickDatasetParameters
         Next
         Dim frm As New frmPickSeries(mfrmParent, mPrefs, mdsInfo, filter, paramsList, paramInfoHT)
         mfrmParent.frmDict.Add(frm.Name, frm)
+        AddHandler frm.FormClosed, AddressOf mfrmParent.EndPickers
         frm.StartPosition = FormStartPosition.CenterParent
         frm.Size = Me.Size
         ' Blocks until the series picker closes; its Back shows this form again.

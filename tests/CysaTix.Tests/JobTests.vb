@@ -39,6 +39,51 @@ Public Class JobTests
         Assert.Equal("No available data.", ex.Message)
     End Sub
 
+    ''' <summary>Closing the parameter picker's, then the series picker's window ends the browse with nothing selected.</summary>
+    <Fact>
+    Public Sub ClosingALaterPickersWindowEndsTheBrowse()
+        For Each closeAt In {GetType(CysaTix.frmPickDatasetParameters), GetType(CysaTix.frmPickSeries)}
+            Dim db As IDatabase = Open()
+            Dim clock = Diagnostics.Stopwatch.StartNew()
+            Dim timer As New Timer With {.Interval = 300}
+            Dim acted As New HashSet(Of Form)
+            Dim act = Sub(f As Form, name As String)
+                          If acted.Add(f) Then f.BeginInvoke(CType(Sub() If f.GetType() Is closeAt Then f.Close() Else Find(Of Button)(f, name).PerformClick(), MethodInvoker))
+                      End Sub
+            AddHandler timer.Tick,
+                Sub()
+                    ' a dialog loop left running would hang the test: end them all, and fail below
+                    If clock.Elapsed.TotalSeconds > 30 Then Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList().ForEach(Sub(f) f.DialogResult = DialogResult.Cancel)
+                    Dim shown = Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso f.Enabled).ToList()
+                    If shown.Any(Function(f) TypeOf f Is EdxNOAA.frmWait) Then Return
+                    Dim ds = shown.OfType(Of CysaTix.frmPickDataset)().FirstOrDefault()
+                    Dim prm = shown.OfType(Of CysaTix.frmPickDatasetParameters)().FirstOrDefault()
+                    Dim ser = shown.OfType(Of CysaTix.frmPickSeries)().FirstOrDefault()
+                    If ds IsNot Nothing AndAlso Find(Of DataGridView)(ds, "DataSetsGridView").RowCount > 0 Then
+                        Dim grid = Find(Of DataGridView)(ds, "DataSetsGridView")
+                        grid.ClearSelection()
+                        grid.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells(0).Value) = "NIPA").Selected = True
+                        act(ds, "btnNext")
+                    ElseIf prm IsNot Nothing AndAlso Find(Of ComboBox)(prm, "Frequency") IsNot Nothing Then
+                        Dim table = Find(Of ComboBox)(prm, "TableName")
+                        table.SelectedIndex = table.Items.Cast(Of String)().ToList().FindIndex(Function(s) s.StartsWith("T10105"))
+                        act(prm, "btnNext")
+                    ElseIf ser IsNot Nothing AndAlso Find(Of DataGridView)(ser, "SeriesDataGridView").RowCount = 2 Then
+                        act(ser, "btnSelect")
+                    End If
+                End Sub
+            timer.Start()
+            Dim attrNames As String = Nothing, id As String = Nothing, attr As Object = Nothing
+            Try
+                db.SearchByBrowser(Nothing, attrNames)
+            Finally
+                timer.Stop()
+            End Try
+            Assert.True(clock.Elapsed.TotalSeconds < 30, closeAt.Name & " closed, the browse went on")
+            Assert.False(db.SearchNext(id, attr))
+        Next
+    End Sub
+
     ''' <summary>
     ''' Through the three pickers as a user goes: NIPA, then table T10105 with every frequency, then
     ''' back and forward again, then only the quarterly series. The host gets it through SearchNext
