@@ -797,6 +797,11 @@ Public Class uoPickStationDataTypes
 
         End If
     End Sub
+    Private Sub StationsDataGridView_DataSourceChanged(sender As Object, e As EventArgs) Handles StationsDataGridView.DataSourceChanged
+        ' Rows saved from an earlier page or view are no longer in the grid; under Mono
+        ' CellBeginEdit comes before CellMouseDown and would reselect them.
+        mSelectedRows.Clear()
+    End Sub
     Private Sub StationsDataGridView_CellMouseUp(sender As Object, e As DataGridViewCellMouseEventArgs) Handles StationsDataGridView.CellMouseUp
         Dim hti As DataGridView.HitTestInfo = StationsDataGridView.HitTest(e.X, e.Y)
 

@@ -93,6 +93,48 @@ Public Class JobTests
         Assert.Equal("FIPS:36", CType(pairs("GHCND:USW00094728_PRCP"), jobDownloadStationData.CollInfo).LocationID)
     End Sub
 
+    ''' <summary>Ticks rows of the station × data-type table on its second page, as a click does, then selects them.</summary>
+    <Fact>
+    Public Sub RowsTickedOnALaterPageAreSelected()
+        Dim prefs = Server.Prefs()
+        Dim attrs As New Hashtable From {{"name", "Daily Summaries"}, {"mindate", "2020-01-01"}, {"maxdate", "2024-06-30"}, {"yrsPerQuery", 10}, {"freq", "D"}}
+        Dim types As New List(Of KeyValuePair(Of String, String)), locatedIn As New Hashtable
+        For Each t In {"PRCP", "SNOW"}
+            types.Add(New KeyValuePair(Of String, String)(t, t))
+            locatedIn(t) = New dataTypeInfo With {.datatypeName = t, .datatypeNotes = New List(Of String) From {"FIPS:36"}}
+        Next
+        Using frm As New frmSelectFilter("t")
+            Dim pick As New uoPickStationDataTypes(frm, New clsJsonResponseReader(prefs), prefs, "GHCND", attrs, New List(Of String) From {"locationid=FIPS:36"},
+                                                   types, "ST", "State", New List(Of String) From {"New York"}, False, locatedIn)
+            frm.Controls.Add(pick)
+            frm.Show()
+            Dim find = Function(name As String) pick.Controls.Find(name, True)(0)
+            Dim grid As DataGridView = find("StationsDataGridView")
+            Dim sw = Diagnostics.Stopwatch.StartNew()
+            While grid.RowCount < 1000 AndAlso sw.Elapsed.TotalSeconds < 60
+                Windows.Forms.Application.DoEvents()
+            End While
+            Dim click = Sub(row As Integer)
+                            Dim r = grid.GetCellDisplayRectangle(0, row, False)
+                            For Each m In {"OnMouseDown", "OnMouseUp", "OnMouseClick"}
+                                GetType(Control).GetMethod(m, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New MouseEventArgs(MouseButtons.Left, 1, r.X + r.Width \ 2, r.Y + r.Height \ 2, 0)})
+                            Next
+                            Windows.Forms.Application.DoEvents()
+                        End Sub
+            CType(find("CheckBox1"), CheckBox).Checked = False
+            click(0)
+            grid.EndEdit()   ' as the grid losing the focus to the page button does
+            CType(find("NextPage"), Button).PerformClick()
+            click(0)
+            click(1)
+            click(0)
+            Assert.Equal({False, True, False}, grid.Rows.Cast(Of DataGridViewRow)().Take(3).Select(Function(r) CBool(r.Cells(0).Value)))
+            Dim ticked As String = grid.Rows(1).Cells(1).Value & "." & grid.Rows(1).Cells(4).Value & ".GHCND.FIPS:36.20200101"
+            CType(find("btnSelect"), Button).PerformClick()
+            Assert.Equal({ticked}, frm.seriesSelected.Keys)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub ErrorsReachTheHostAsComExceptions()
         Dim mgr As New NOAADatabaseMgr
