@@ -33,4 +33,47 @@ Module Helpers
     Public Function Find(Of T As Control)(ByVal ctl As Control, ByVal name As String) As T
         Return CType(ctl.Controls.Find(name, True).FirstOrDefault(), T)
     End Function
+
+    ''' <summary>
+    ''' Runs the browse as a user meets it: every 300 ms, unless a download is showing, onTick gets the
+    ''' visible dataset, parameter and series pickers (Nothing for one not shown). After limit seconds
+    ''' every dialog is ended, so a dialog loop left running fails the test instead of hanging it.
+    ''' </summary>
+    Public Function Browse(ByVal db As IDatabase, ByVal limit As Integer,
+                           ByVal onTick As Action(Of CysaTix.frmPickDataset, CysaTix.frmPickDatasetParameters, CysaTix.frmPickSeries)) As Object
+        Dim clock = Diagnostics.Stopwatch.StartNew()
+        Dim timer As New Timer With {.Interval = 300}
+        AddHandler timer.Tick,
+            Sub()
+                If clock.Elapsed.TotalSeconds > limit Then Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList().ForEach(Sub(f) f.DialogResult = DialogResult.Cancel)
+                Dim shown = Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso f.Enabled).ToList()
+                If shown.Any(Function(f) TypeOf f Is EdxNOAA.frmWait) Then Return
+                onTick(shown.OfType(Of CysaTix.frmPickDataset)().FirstOrDefault(), shown.OfType(Of CysaTix.frmPickDatasetParameters)().FirstOrDefault(),
+                       shown.OfType(Of CysaTix.frmPickSeries)().FirstOrDefault())
+            End Sub
+        timer.Start()
+        Dim attrNames As String = Nothing
+        Try
+            Return db.SearchByBrowser(Nothing, attrNames)
+        Finally
+            timer.Stop()
+        End Try
+    End Function
+
+    ''' <summary>Selects NIPA in the dataset picker once its list has loaded; False before.</summary>
+    Public Function PickNipa(ByVal ds As CysaTix.frmPickDataset) As Boolean
+        Dim grid = Find(Of DataGridView)(ds, "DataSetsGridView")
+        If grid.RowCount = 0 Then Return False
+        grid.ClearSelection()
+        grid.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells(0).Value) = "NIPA").Selected = True
+        Return True
+    End Function
+
+    ''' <summary>Chooses table T10105 in the parameter picker once its parameters are shown; False before.</summary>
+    Public Function PickT10105(ByVal prm As CysaTix.frmPickDatasetParameters) As Boolean
+        If Find(Of ComboBox)(prm, "Frequency") Is Nothing Then Return False
+        Dim table = Find(Of ComboBox)(prm, "TableName")
+        table.SelectedIndex = table.Items.Cast(Of String)().ToList().FindIndex(Function(s) s.StartsWith("T10105"))
+        Return True
+    End Function
 End Module

@@ -44,42 +44,22 @@ Public Class JobTests
     Public Sub ClosingALaterPickersWindowEndsTheBrowse()
         For Each closeAt In {GetType(CysaTix.frmPickDatasetParameters), GetType(CysaTix.frmPickSeries)}
             Dim db As IDatabase = Open()
-            Dim clock = Diagnostics.Stopwatch.StartNew()
-            Dim timer As New Timer With {.Interval = 300}
             Dim acted As New HashSet(Of Form)
             Dim act = Sub(f As Form, name As String)
                           If acted.Add(f) Then f.BeginInvoke(CType(Sub() If f.GetType() Is closeAt Then f.Close() Else Find(Of Button)(f, name).PerformClick(), MethodInvoker))
                       End Sub
-            AddHandler timer.Tick,
-                Sub()
-                    ' a dialog loop left running would hang the test: end them all, and fail below
-                    If clock.Elapsed.TotalSeconds > 30 Then Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList().ForEach(Sub(f) f.DialogResult = DialogResult.Cancel)
-                    Dim shown = Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso f.Enabled).ToList()
-                    If shown.Any(Function(f) TypeOf f Is EdxNOAA.frmWait) Then Return
-                    Dim ds = shown.OfType(Of CysaTix.frmPickDataset)().FirstOrDefault()
-                    Dim prm = shown.OfType(Of CysaTix.frmPickDatasetParameters)().FirstOrDefault()
-                    Dim ser = shown.OfType(Of CysaTix.frmPickSeries)().FirstOrDefault()
-                    If ds IsNot Nothing AndAlso Find(Of DataGridView)(ds, "DataSetsGridView").RowCount > 0 Then
-                        Dim grid = Find(Of DataGridView)(ds, "DataSetsGridView")
-                        grid.ClearSelection()
-                        grid.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells(0).Value) = "NIPA").Selected = True
-                        act(ds, "btnNext")
-                    ElseIf prm IsNot Nothing AndAlso Find(Of ComboBox)(prm, "Frequency") IsNot Nothing Then
-                        Dim table = Find(Of ComboBox)(prm, "TableName")
-                        table.SelectedIndex = table.Items.Cast(Of String)().ToList().FindIndex(Function(s) s.StartsWith("T10105"))
-                        act(prm, "btnNext")
-                    ElseIf ser IsNot Nothing AndAlso Find(Of DataGridView)(ser, "SeriesDataGridView").RowCount = 2 Then
-                        act(ser, "btnSelect")
-                    End If
-                End Sub
-            timer.Start()
-            Dim attrNames As String = Nothing, id As String = Nothing, attr As Object = Nothing
-            Try
-                db.SearchByBrowser(Nothing, attrNames)
-            Finally
-                timer.Stop()
-            End Try
+            Dim clock = Diagnostics.Stopwatch.StartNew()
+            Browse(db, 30, Sub(ds, prm, ser)
+                               If ds IsNot Nothing AndAlso PickNipa(ds) Then
+                                   act(ds, "btnNext")
+                               ElseIf prm IsNot Nothing AndAlso PickT10105(prm) Then
+                                   act(prm, "btnNext")
+                               ElseIf ser IsNot Nothing AndAlso Find(Of DataGridView)(ser, "SeriesDataGridView").RowCount = 2 Then
+                                   act(ser, "btnSelect")
+                               End If
+                           End Sub)
             Assert.True(clock.Elapsed.TotalSeconds < 30, closeAt.Name & " closed, the browse went on")
+            Dim id As String = Nothing, attr As Object = Nothing
             Assert.False(db.SearchNext(id, attr))
         Next
     End Sub
@@ -93,46 +73,22 @@ Public Class JobTests
     Public Sub BrowseHandsThePickedSeriesToTheHost()
         Dim db As IDatabase = Open()
         Dim stage As Integer = 0, listed As New List(Of String)
-        Dim clock = Diagnostics.Stopwatch.StartNew()
-        Dim timer As New Timer With {.Interval = 300}
         Dim click = Sub(f As Form, name As String) f.BeginInvoke(CType(Sub() Find(Of Button)(f, name).PerformClick(), MethodInvoker))
-        AddHandler timer.Tick,
-            Sub()
-                Dim shown = Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso f.Enabled).ToList()
-                If clock.Elapsed.TotalSeconds > 60 Then
-                    shown.Where(Function(f) f.Modal).ToList().ForEach(Sub(f) f.Close())
-                    Return
-                End If
-                If shown.Any(Function(f) TypeOf f Is EdxNOAA.frmWait) Then Return
-                Dim ds = shown.OfType(Of CysaTix.frmPickDataset)().FirstOrDefault()
-                Dim prm = shown.OfType(Of CysaTix.frmPickDatasetParameters)().FirstOrDefault()
-                Dim ser = shown.OfType(Of CysaTix.frmPickSeries)().FirstOrDefault()
-                If stage = 0 AndAlso ds IsNot Nothing AndAlso Find(Of DataGridView)(ds, "DataSetsGridView").RowCount > 0 Then
-                    Dim grid = Find(Of DataGridView)(ds, "DataSetsGridView")
-                    listed = grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value)).ToList()
-                    grid.ClearSelection()
-                    grid.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells(0).Value) = "NIPA").Selected = True
-                    stage = 1 : click(ds, "btnNext")
-                ElseIf (stage = 1 OrElse stage = 3) AndAlso prm IsNot Nothing AndAlso Find(Of ComboBox)(prm, "Frequency") IsNot Nothing Then
-                    Dim table = Find(Of ComboBox)(prm, "TableName")
-                    table.SelectedIndex = table.Items.Cast(Of String)().ToList().FindIndex(Function(s) s.StartsWith("T10105"))
-                    Assert.Equal("ALL", Find(Of ComboBox)(prm, "Frequency").Text)
-                    stage += 1 : click(prm, "btnNext")
-                ElseIf stage = 2 AndAlso ser IsNot Nothing AndAlso Find(Of DataGridView)(ser, "SeriesDataGridView").RowCount = 2 Then
-                    stage = 3 : click(ser, "btnBack")
-                ElseIf stage = 4 AndAlso ser IsNot Nothing AndAlso Find(Of DataGridView)(ser, "SeriesDataGridView").RowCount = 2 Then
-                    Find(Of CheckBox)(ser, "SelectAllCB").Checked = False
-                    Find(Of DataGridView)(ser, "SeriesDataGridView").Rows(1).Cells(0).Value = True
-                    stage = 5 : click(ser, "btnSelect")
-                End If
-            End Sub
-        timer.Start()
-        Dim attrNames As String = Nothing
-        Try
-            Assert.Null(db.SearchByBrowser(Nothing, attrNames))
-        Finally
-            timer.Stop()
-        End Try
+        Assert.Null(Browse(db, 60, Sub(ds, prm, ser)
+                                       If stage = 0 AndAlso ds IsNot Nothing AndAlso PickNipa(ds) Then
+                                           listed = Find(Of DataGridView)(ds, "DataSetsGridView").Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value)).ToList()
+                                           stage = 1 : click(ds, "btnNext")
+                                       ElseIf (stage = 1 OrElse stage = 3) AndAlso prm IsNot Nothing AndAlso PickT10105(prm) Then
+                                           Assert.Equal("ALL", Find(Of ComboBox)(prm, "Frequency").Text)
+                                           stage += 1 : click(prm, "btnNext")
+                                       ElseIf stage = 2 AndAlso ser IsNot Nothing AndAlso Find(Of DataGridView)(ser, "SeriesDataGridView").RowCount = 2 Then
+                                           stage = 3 : click(ser, "btnBack")
+                                       ElseIf stage = 4 AndAlso ser IsNot Nothing AndAlso Find(Of DataGridView)(ser, "SeriesDataGridView").RowCount = 2 Then
+                                           Find(Of CheckBox)(ser, "SelectAllCB").Checked = False
+                                           Find(Of DataGridView)(ser, "SeriesDataGridView").Rows(1).Cells(0).Value = True
+                                           stage = 5 : click(ser, "btnSelect")
+                                       End If
+                                   End Sub))
         Assert.Equal(5, stage)
         Assert.Equal({"GDPbyIndustry", "ITA", "NIPA", "RegionalData"}, listed)
         Assert.Equal("NIPA", Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\CysaTix", "LastDatasetID", ""))
