@@ -198,19 +198,16 @@ Public Class ucSelectSeries
     End Sub
 
     ''' <summary>
-    ''' Builds one key per selected row and passes the set to the parent, which then receives
-    ''' Message.
+    ''' Builds one key per selected row, with its EiaSeriesInfo; the export and the drag hand on the
+    ''' same keys.
     ''' </summary>
-    Private Sub SelectSeries(Message As EViewsEdx.MessageId)
+    Private Function SelectedSeriesKeys() As Hashtable
         Dim selectedHT As New Hashtable
 
         ' Spaces are removed after the arrow replacement, so "elec -> retail" becomes
         ' "elec!retail".
         Dim selectstring As String = mRoutesSelected.Replace("->", "!")   ' new
         selectstring = selectstring.Replace(" ", "") ' new
-
-        Me.Cursor = Cursors.WaitCursor
-        Application.DoEvents()
 
         If SeriesGridView.SelectedRows.Count > 0 Then
             For Each row As DataGridViewRow In SeriesGridView.SelectedRows
@@ -253,6 +250,16 @@ Public Class ucSelectSeries
                 selectedHT.Add(serieskey, sinfo)
             Next
         End If
+        Return selectedHT
+    End Function
+
+    ''' <summary>
+    ''' Passes the keys of the selected rows to the parent, which then receives Message.
+    ''' </summary>
+    Private Sub SelectSeries(Message As EViewsEdx.MessageId)
+        Me.Cursor = Cursors.WaitCursor
+        Application.DoEvents()
+        Dim selectedHT As Hashtable = SelectedSeriesKeys()
 
         If selectedHT.Count = 0 Then
             MsgBox("No series selected.")
@@ -313,59 +320,9 @@ Public Class ucSelectSeries
     Private Sub SeriesGridView_MouseMove(sender As Object, e As MouseEventArgs) Handles SeriesGridView.MouseMove
 
         If SeriesGridView.AllowMultiRowDrag AndAlso e.Button <> MouseButtons.None Then
-            Dim selectedHT As New Hashtable
-            Dim selectstring As String = mRoutesSelected.Replace("->", "!")   ' new
-            selectstring = selectstring.Replace(" ", "") ' new
-
-            Dim colcount As Integer
-            colcount = SeriesGridView.Columns.Count
-
             Me.Cursor = Cursors.WaitCursor
             Application.DoEvents()
-
-            If SeriesGridView.SelectedRows.Count > 0 Then
-                For Each row As DataGridViewRow In SeriesGridView.SelectedRows
-                    Dim sinfo As New EiaSeriesInfo
-                    sinfo.freq = SeriesGridView.Rows(row.Index).Cells("freq").Value
-                    If sinfo.freq.Equals("hourly") Or sinfo.freq.Equals("local-hourly") Then
-                        sinfo.freq = "H"
-                    Else
-                        sinfo.freq = SeriesGridView.Rows(row.Index).Cells("freq").Value
-                    End If
-                    sinfo.description = ""
-                    Dim colIndex As Integer = 0
-                    Dim retstr As String
-                    retstr = selectstring + "__"
-                    Dim filterList As New List(Of String)
-                    Dim dfList As New List(Of String)
-                    For Each col As DataGridViewCell In row.Cells
-                        ' The row's data type is its DataType cell, as in SelectSeries.
-                        If SeriesGridView.Columns(colIndex).HeaderText = "DataType" Then
-                            dfList.Add(col.Value.ToString)
-                        End If
-
-                        For Each df In mRouteFilters.facetList
-                            If df.id.Equals(SeriesGridView.Columns(colIndex).HeaderText) Then
-                                filterList.Add(SeriesGridView.Columns(colIndex).HeaderText + "=" + Replace(col.Value.ToString, "_", "^"))
-
-                            End If
-                        Next
-                        colIndex += 1
-                    Next
-                    ' add for each data filter here
-
-                    For Each dataf In dfList
-                        Dim datatype As String
-                        datatype = dataf
-
-                        Dim serieskey As String
-                        ' Drag keys are built like the export keys, for example
-                        ' "elec!retail__sectorid=RES.price.M".
-                        serieskey = retstr + String.Join("_", filterList.ToArray) + "." + datatype + "." + sinfo.freq
-                        selectedHT.Add(serieskey, sinfo)
-                    Next
-                Next
-            End If
+            Dim selectedHT As Hashtable = SelectedSeriesKeys()
 
             With mfrmParent
                 If .PrepareCurrentSelection(selectedHT) Then
