@@ -126,11 +126,7 @@ Public Class frmPickSeries
             mds.Tables.Add(dtbl)
             ' The grid is bound through a DataView so ApplyFilter can swap views while checks stay
             ' in the DataRows.
-            Dim dview As DataView = New DataView(mds.Tables(0))
-            Me.SeriesDataGridView.DataSource = dview
-            Me.SeriesDataGridView.Columns("MyCheck").HeaderText = "  "
-            Me.SeriesDataGridView.Columns("MyCheck").Frozen = True
-            Me.SeriesDataGridView.Columns("Series_Name").Visible = False
+            ShowSeriesView(New DataView(mds.Tables(0)))
         End If
         For Each serie In seriesInfo
             Dim row As DataRow = dtbl.NewRow()
@@ -342,6 +338,17 @@ Public Class frmPickSeries
         UpdateLabel()
     End Sub
 
+    ''' <summary>
+    ''' Binds the grid to a view of the series table; a new data source regenerates the columns, so
+    ''' the check column's blank header and the hidden Series_Name are set each time.
+    ''' </summary>
+    Private Sub ShowSeriesView(ByVal view As DataView)
+        Me.SeriesDataGridView.DataSource = view
+        Me.SeriesDataGridView.Columns("MyCheck").HeaderText = "  "
+        Me.SeriesDataGridView.Columns("MyCheck").Frozen = True
+        Me.SeriesDataGridView.Columns("Series_Name").Visible = False
+    End Sub
+
     Private Sub ApplyFilter_Click(sender As Object, e As EventArgs) Handles ApplyFilter.Click
         Dim dataTblColCount As Integer = SeriesDataGridView.ColumnCount
         Dim filterStr As String = ""
@@ -360,11 +367,7 @@ Public Class frmPickSeries
         ' A fresh view over the same table, so checks made under an earlier filter are kept.
         Dim dView As DataView = New DataView(mds.Tables(0))
         dView.RowFilter = String.Join(" Or ", filtersList.ToArray())
-        SeriesDataGridView.DataSource = dView
-        ' A new data source regenerates the columns, so the settings Load made are made again.
-        Me.SeriesDataGridView.Columns("MyCheck").HeaderText = "  "
-        Me.SeriesDataGridView.Columns("MyCheck").Frozen = True
-        Me.SeriesDataGridView.Columns("Series_Name").Visible = False
+        ShowSeriesView(dView)
         If (FilterTB.TextLength > 0) Then
             TotalFoundLabel.Text = SeriesDataGridView.RowCount & " item(s) found"
         Else
