@@ -5,13 +5,17 @@ Imports System.Net
 Module Helpers
     Public Const Key As String = "BEA-TEST-KEY-0001"
 
-    ''' <summary>The BEA service of the local web API stand-in; its self-signed certificate is accepted for loopback only.</summary>
+    Sub New()
+        ' The local web API stand-in's certificate is self-signed: accepted for loopback only.
+        ServicePointManager.SecurityProtocol = ServicePointManager.SecurityProtocol Or SecurityProtocolType.Tls12
+        ServicePointManager.ServerCertificateValidationCallback =
+            Function(sender, cert, chain, errors) errors = Security.SslPolicyErrors.None OrElse
+                (TypeOf sender Is HttpWebRequest AndAlso {"127.0.0.1", "localhost"}.Contains(CType(sender, HttpWebRequest).RequestUri.Host))
+    End Sub
+
+    ''' <summary>The BEA service of the local web API stand-in.</summary>
     Public ReadOnly Property Server As String
         Get
-            ServicePointManager.SecurityProtocol = ServicePointManager.SecurityProtocol Or SecurityProtocolType.Tls12
-            ServicePointManager.ServerCertificateValidationCallback =
-                Function(sender, cert, chain, errors) errors = Security.SslPolicyErrors.None OrElse
-                    (TypeOf sender Is HttpWebRequest AndAlso {"127.0.0.1", "localhost"}.Contains(CType(sender, HttpWebRequest).RequestUri.Host))
             Return If(Environment.GetEnvironmentVariable("EDX_TEST_SERVER"), "https://127.0.0.1:5443").TrimEnd("/"c) & "/bea/api/data"
         End Get
     End Property

@@ -7,10 +7,13 @@ Imports System.Net
 Public Module Server
     Public Const Token As String = "EdxNoaaTestToken"
 
-    Public Function BaseUrl() As String
+    Sub New()
         ServicePointManager.ServerCertificateValidationCallback =
             Function(sender, cert, chain, errors) errors = Security.SslPolicyErrors.None OrElse
                 (TypeOf sender Is HttpWebRequest AndAlso CType(sender, HttpWebRequest).RequestUri.IsLoopback)
+    End Sub
+
+    Public Function BaseUrl() As String
         Dim server As String = Environment.GetEnvironmentVariable("EDX_TEST_SERVER")
         If String.IsNullOrEmpty(server) Then server = "https://127.0.0.1:5443"
         Return server.TrimEnd("/"c) & "/noaa/cdo-web/api/v2"
