@@ -2197,8 +2197,9 @@ Public Class FredParser
 
             ' sort list into popularity order
             Dim group As FredTagGroupInfo = TagGroupLookup(groupId)
-            ' Tags are sorted by the group's sort field, highest first, then cut to itemLimit.
-            list.Sort(New tagComparer(group.tagSortField, True))
+            ' Tags are sorted by the group's sort field, highest first, then cut to itemLimit. A
+            ' group with no sort field (freq, seas and groups a reply added) sorts by popularity.
+            list.Sort(New tagComparer(If(group.tagSortField, "popularity"), True))
 
             ' if list is too long, truncate it
             '-----------------------------------

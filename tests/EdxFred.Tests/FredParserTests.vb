@@ -171,5 +171,9 @@ Public Class FredParserTests
         Assert.DoesNotContain("newgrp", FredParser.GetTagGroups(True))
         Assert.Equal(New String() {"t-x"}, FredParser.TagGroupContents("newgrp", 5, more, Nothing))
         Assert.False(more)
+        ' freq has no sort field of its own: it is cut by popularity too
+        Assert.True(Reply("{'tags':[{'name':'daily','group_id':'freq','popularity':10},{'name':'weekly','group_id':'freq','popularity':20}," &
+                          "{'name':'monthly','group_id':'freq','popularity':90},{'name':'annual','group_id':'freq','popularity':80}]}").ReadTagsReply(n))
+        Assert.Equal(New String() {"monthly", "annual"}, FredParser.TagGroupContents("freq", 2, more, Nothing))
     End Sub
 End Class
