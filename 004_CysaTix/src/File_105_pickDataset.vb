@@ -192,6 +192,8 @@ Public Class frmPickDataset
         If mds.Tables.Count > 0 Then
 
             Dim dv = New DataView(mds.Tables(0))
+            ' Sorted by name as on load.
+            dv.Sort = "DataSetName"
 
             ' An empty filter rebinds the grid to every row.
             If FilterTB.TextLength > 0 Then

@@ -224,6 +224,8 @@ Public Class frmPickSeries
             End If
         Next
 
+        ' The form to show is looked for afresh: first a parameter picker, else the dataset picker.
+        prevForm = Nothing
         For Each kvp As KeyValuePair(Of String, Form) In mfrmParent.frmDict
             If (TypeOf kvp.Value Is frmPickDatasetParameters) Then
                 prevForm = kvp.Value
