@@ -78,6 +78,7 @@ Public Class BrowseDialog
                 End If
             End If
         End If
+        fdlg.Dispose()
 
 
     End Sub
@@ -104,6 +105,7 @@ Public Class BrowseDialog
             End If
 
         End If
+        bdl.Dispose()
     End Sub
 
 

@@ -246,8 +246,8 @@ Public Class Database
           bbergFieldId = manager.SplitFieldSpec(userFieldNameTemp, staticField)
           reqElem.AppendValue(bbergFieldId)
           If Len(userFieldNameTemp) > 0 Then
-            ' Hashtable.Add throws if the same Bloomberg field is given an alias twice across the
-            ' "All" list and the sector list.
+            ' A field given an alias in both the "All" list and the sector list takes the
+            ' sector's, set in the loop below.
             fieldHash.Add(bbergFieldId, userFieldNameTemp)
           End If
         Next
@@ -262,7 +262,7 @@ Public Class Database
           bbergFieldId = manager.SplitFieldSpec(userFieldNameTemp, staticField)
           reqElem.AppendValue(bbergFieldId)
           If Len(userFieldNameTemp) > 0 Then
-            fieldHash.Add(bbergFieldId, userFieldNameTemp)
+            fieldHash(bbergFieldId) = userFieldNameTemp
           End If
         Next
         fieldCount += sfields.Count
@@ -563,7 +563,7 @@ Public Class Database
     If Len(rawDataRange) > 0 Then
       Dim spaceIndex As Integer = rawDataRange.IndexOf(" ")
       If spaceIndex = -1 Then
-        spaceIndex = rawDataRange.IndexOf("\t")
+        spaceIndex = rawDataRange.IndexOf(vbTab)
       End If
 
       Dim rawDate As String = rawDataRange
@@ -1308,9 +1308,11 @@ Public Class Database
       manager.lastOverrideSpecification = dialog.overrideSpecification.Text
 
       searchText = dialog.InstrumentSearchText.Text
+      dialog.Dispose()
       SearchByAttributes(searchText, "Name,Description")
       attrNames = "Name,Description"
     Else
+      dialog.Dispose()
       Throw New System.Runtime.InteropServices.COMException("", -2147220090)
     End If
 

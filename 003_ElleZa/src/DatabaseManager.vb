@@ -244,8 +244,8 @@ Public Class DatabaseManager
     End Function
     
     ''' <summary>
-    ''' ticker is ByRef, and the aliases Crncy, Cmdty and Mmkt are rewritten to the listed spelling.
-    ''' Matching is case-sensitive.
+    ''' ticker is ByRef, and the aliases Crncy, Cmdty and Mmkt, and M-mkt as proper-casing leaves
+    ''' M-Mkt, are rewritten to the listed spelling. Matching is case-sensitive.
     ''' </summary>
     Public Function IsYellowKey(ByRef ticker As String) As Boolean
         FillYellowKeys()
@@ -257,7 +257,7 @@ Public Class DatabaseManager
         ElseIf ticker = "Cmdty" Then
             ticker = "Comdty"
             Return True
-        ElseIf ticker = "Mmkt" Then
+        ElseIf ticker = "Mmkt" OrElse ticker = "M-mkt" Then
             ticker = "M-Mkt"
             Return True
         Else
@@ -675,6 +675,7 @@ Public Class DatabaseManager
         ' list is replaced by it.
         Dim oldDefaults = CloneDefaultFields()
         Dim r = dlg.ShowDialog
+        dlg.Dispose()
         If r = DialogResult.OK Then
             prefs = GetAttributePreferenceString()
             Return True
@@ -765,7 +766,9 @@ Public Class DatabaseManager
             If colonIndex >= 0 Then
                 Dim ykText As String = Left(ykstring, colonIndex).Trim()
                 ' get the yellow key "Field1, Field2, Field3 etc"
-                Dim yk As Integer = YellowKeyNumber(StrConv(ykText, VbStrConv.ProperCase))
+                ' StrConv starts a word only after a space, so the letter after the hyphen of
+                ' M-Mkt is raised again.
+                Dim yk As Integer = YellowKeyNumber(StrConv(ykText, VbStrConv.ProperCase).Replace("M-mkt", "M-Mkt"))
                 If yk >= -1 Then
                     Dim fieldstring As String = ykstring.Substring(colonIndex + 1)
                     ' get rid of the blank elements if there are any
@@ -1123,6 +1126,9 @@ Public Class DatabaseManager
                                             Exit For
                                         End If
                                     Next
+                                    ' A field asked for by an id or alias comes back under its
+                                    ' mnemonic, which no name matches; it keeps its reply position.
+                                    If j = fieldNames.Count Then j = i
                                     outInfo(j) = outEntry
                                 End If
                             Next

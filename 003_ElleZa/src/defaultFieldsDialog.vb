@@ -134,7 +134,9 @@ Public Class defaultFieldsDialog
                         If currentSector > 0 Then
                             Dim allFields As String() = manager.defaultStaticFields.Item(0)
                             If Not allFields Is Nothing Then
-                                If allFields.Contains(fieldName) Then
+                                ' All entries may carry a name, as in "CRNCY(Currency)", so their
+                                ' mnemonics are compared.
+                                If allFields.Any(Function(f) manager.SplitFieldSpec(Nothing, f) = fieldName) Then
                                     MsgBox("Field '" & fieldName & "' has already been added to All sectors", vbExclamation)
                                     doIt = False
                                 End If

@@ -10,7 +10,7 @@ namespace Bloomberglp.Blpapi
 {
     class FieldDef
     {
-        public string Mnemonic, DataType, FType, Description, Documentation;
+        public string Mnemonic, DataType, FType, Description, Documentation, Id;
         public char Kind;            // S static only, H history (and a current value), R real-time only
         public string[] Sectors, Overrides;
     }
@@ -55,7 +55,8 @@ namespace Bloomberglp.Blpapi
                         store.Fields.Add(new FieldDef
                         {
                             Mnemonic = p[1], DataType = p[2], FType = p[3], Kind = p[4][0],
-                            Sectors = List(p[5]), Overrides = List(p[6]), Description = p[7], Documentation = p[8]
+                            Sectors = List(p[5]), Overrides = List(p[6]), Description = p[7], Documentation = p[8],
+                            Id = p.Length > 9 ? p[9] : null
                         });
                         break;
                     case "S":
@@ -103,9 +104,11 @@ namespace Bloomberglp.Blpapi
             return Securities.FirstOrDefault(s => Key(s.Id) == Key(id ?? ""));
         }
 
+        // A field is asked for by its mnemonic or by its id.
         public FieldDef Field(string mnemonic)
         {
-            return Fields.FirstOrDefault(f => string.Equals(f.Mnemonic, (mnemonic ?? "").Trim(), StringComparison.OrdinalIgnoreCase));
+            return Fields.FirstOrDefault(f => string.Equals(f.Mnemonic, (mnemonic ?? "").Trim(), StringComparison.OrdinalIgnoreCase)
+                                            || string.Equals(f.Id, (mnemonic ?? "").Trim(), StringComparison.OrdinalIgnoreCase));
         }
 
         /// <summary>Observation dates: weekdays for daily data, month ends for monthly data.</summary>

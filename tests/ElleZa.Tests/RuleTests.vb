@@ -41,6 +41,8 @@ Public Class RuleTests
         Using d = New Dialogs().Press("OK").Press("OK")
             Assert.False(mgr.SetAttributePreferencesFromString("All:PX-LAST", False))
             Assert.True(mgr.SetAttributePreferencesFromString("All:PX_LAST(Price),NAME;Equity:name", True))
+            ' a field given by its id comes back under its mnemonic
+            Assert.True(mgr.SetAttributePreferencesFromString("All:PR901(Price)", True))
             Assert.False(mgr.SetAttributePreferencesFromString("All:PX_LAST,NOT_A_FIELD", True))
             Assert.True(d.Done)
         End Using
