@@ -359,7 +359,7 @@ endOfCategories:
         ht = New System.Collections.Hashtable
         i = ids.GetEnumerator
         Do While i.MoveNext
-            key = i.Current
+            key = i.Key
             ht.Add(key, cachedSeriesInfo.Item(key))
         Loop
         GetSelectedSeriesHT = ht.GetEnumerator
@@ -570,7 +570,7 @@ endOfCategories:
     '   Reads an array of EIA series objects
     '=================================================================
     Public Function ReadSeries(ByRef id As String, Optional ByVal skipSeriesData As Boolean = False, Optional ByRef seriesInfo As EiaSeriesInfo = Nothing) As Boolean
-        Dim i As Integer, Success As Boolean
+        Dim i As Integer, Success As Boolean, obsRead As Boolean = False
         Dim iname, ifreq, iStart, iEnd, sTmp As String
         Dim ilastupdate As Date
         '
@@ -618,9 +618,9 @@ endOfCategories:
                 Exit Function
             End If
             '
-            'Process the attribute if room
+            'Process the attribute if room, keeping two slots for start and end, added after the loop
             '
-            If (i >= seriesAttributeBufferSize) Then
+            If (i + 2 >= seriesAttributeBufferSize) Then
                 seriesAttributeBufferSize *= 2
                 ReDim Preserve seriesAttributeBufferNames(seriesAttributeBufferSize)
                 ReDim Preserve seriesAttributeBufferVals(seriesAttributeBufferSize)
@@ -723,6 +723,7 @@ endOfCategories:
                         ReadSeries = False
                         Exit Function
                     End If
+                    obsRead = True
                 Else
                     j.SkipValue()
                 End If
@@ -823,15 +824,15 @@ endOfCategories:
         '
         ' Convert frequency values to offsets for historical methods.
         '
-        If ifreq = "M" Then
+        If obsRead AndAlso ifreq = "M" Then
             ' Observation ids are rewritten in place with the same rules as start and end, for
-            ' example "201703" -> "2017M03". This covers whatever seriesObsBufferCount currently
-            ' holds.
+            ' example "201703" -> "2017M03", only when this series' own observations were read:
+            ' ids left from an earlier series are converted already.
             For k As Integer = 0 To (seriesObsBufferCount - 1)
                 Dim tmp As String = seriesObsBufferIds(k)
                 seriesObsBufferIds(k) = Left(tmp, 4) & "M" & Mid(tmp, 5)
             Next
-        ElseIf ifreq = "H" OrElse ifreq = "HL" Then
+        ElseIf obsRead AndAlso (ifreq = "H" OrElse ifreq = "HL") Then
             For k As Integer = 0 To (seriesObsBufferCount - 1)
                 Dim tmp As String = seriesObsBufferIds(k)
                 Dim tmpId As String = Left(tmp, 4) & "-" & Mid(tmp, 5, 2) & "-" & Mid(tmp, 7, 2) & " " & Mid(tmp, 10, 2) & ":00"
@@ -1618,10 +1619,9 @@ endOfCategories:
         ' table returned then holds only the rows collected before the failure.
         Try
             Dim result As JObject
-            ' Encoding.ASCII turns every byte above 127 into "?", so non-ASCII text in names and
-            ' descriptions reaches the caller as question marks. The same decoding is used by
-            ' every parser in this class.
-            result = JObject.Parse(Encoding.ASCII.GetString(content))
+            ' Replies are read as UTF-8, so names and descriptions keep their non-ASCII text, as
+            ' in every parser in this class.
+            result = JObject.Parse(Encoding.UTF8.GetString(content))
             Dim totalcount = result("response")("numFound")
             Dim pagedata = result("response")("docs")
             Dim tot As Integer = Convert.ToInt32(totalcount.ToString())
@@ -1684,11 +1684,11 @@ endOfCategories:
             Exit Function
         End If
 
-        result = JObject.Parse(Encoding.ASCII.GetString(content))
+        result = JObject.Parse(Encoding.UTF8.GetString(content))
         Dim freqList As New List(Of frequencyObject)
         Dim facetList As New List(Of facetObject)
         Dim dataFiltersList As New List(Of KeyValuePair(Of String, String))
-        Dim freqarray = result("response")("frequency")
+        Dim freqarray = result("response")?("frequency")
         If freqarray IsNot Nothing AndAlso freqarray.Type = JTokenType.Array Then
             For Each row In freqarray
                 Dim newobj As New frequencyObject
@@ -1702,7 +1702,7 @@ endOfCategories:
             Next
         End If
 
-        Dim facetarray = result("response")("facets")
+        Dim facetarray = result("response")?("facets")
         If facetarray IsNot Nothing AndAlso facetarray.Type = JTokenType.Array Then
             For Each row In facetarray
                 Dim newobj As New facetObject
@@ -1712,9 +1712,9 @@ endOfCategories:
             Next
         End If
 
-        Dim dataarray = result("response")("data")
+        Dim dataarray = result("response")?("data")
 
-        If dataarray IsNot Nothing And dataarray.Count > 0 Then
+        If dataarray IsNot Nothing AndAlso dataarray.Count > 0 Then
             If dataarray.Type = JTokenType.Object Then
                 For Each prop As JProperty In dataarray
                     Dim pname As String = prop.Name.ToString
@@ -1840,7 +1840,7 @@ endOfCategories:
         End If
         Try
             lastName = "a"
-            Dim msg As String = Encoding.ASCII.GetString(content)
+            Dim msg As String = Encoding.UTF8.GetString(content)
             lastName = "b"
             Dim result As JObject = JObject.Parse(msg)
             lastName = "c"
@@ -1937,7 +1937,7 @@ endOfCategories:
 
         Try
             Dim parentId As Integer = -1, childDescription As String = Nothing, notes As String = Nothing
-            Dim result As JObject = JObject.Parse(Encoding.ASCII.GetString(content))
+            Dim result As JObject = JObject.Parse(Encoding.UTF8.GetString(content))
             Dim datasetsarray As JToken = result("response")("routes")
             If datasetsarray IsNot Nothing And datasetsarray.Count > 0 Then
                 If datasetsarray.Type = JTokenType.Array Then
@@ -1959,7 +1959,9 @@ endOfCategories:
                         Dim tname As JToken = row("name")
                         'Array hier
                         ' need to check or create parent of array category
-                        Dim newid As Integer = categoryId + index + 100000000
+                        ' A route's id is its parent's times 100 plus its place, so the routes of
+                        ' different parents never share an id (up to 100 routes a level).
+                        Dim newid As Integer = categoryId * 100 + index
                         Dim tcinfo As EiaCategoryInfo = cachedCategoryInfo.Item(newid)
                         If (tcinfo Is Nothing) Then
                             tcinfo = New EiaCategoryInfo
@@ -1970,7 +1972,7 @@ endOfCategories:
                             tcinfo.id = tid
                             cachedCategoryInfo.Add(newid, tcinfo)
                         Else
-                            tcinfo.notes = notes
+                            tcinfo.notes = tdescription
                             If (tcinfo.location < 0) Then
                                 tcinfo.location = 0
                             End If
@@ -2018,11 +2020,11 @@ endOfCategories:
             Exit Function
         End If
 
-        Dim result As JObject = JObject.Parse(Encoding.ASCII.GetString(content))
-        Dim dataarray As JToken = result("response")("data")
+        Dim result As JObject = JObject.Parse(Encoding.UTF8.GetString(content))
+        Dim dataarray As JToken = result("response")?("data")
         Dim dataType As String = attributesFromIdHT.Item("datatype")
 
-        If dataarray IsNot Nothing And dataarray.Count > 0 Then
+        If dataarray IsNot Nothing AndAlso dataarray.Count > 0 Then
             If dataarray.Type = JTokenType.Array Then
                 For Each prop As JProperty In dataarray(0)
                     Dim pname As String = prop.Name.ToString
@@ -2140,13 +2142,14 @@ endOfCategories:
             End If
         End If
 
-        ' True is returned whenever content is not Nothing. attr is rewritten only when at least
-        ' one attribute was collected, and otherwise keeps what the caller passed.
+        ' True is returned when at least one attribute was collected, and attr is then rewritten.
+        ' Otherwise, as for an error reply to an unknown series id, attr keeps what the caller
+        ' passed and False is returned.
         If seriesAttributeInfo IsNot Nothing And seriesAttributeInfo.Count > 0 Then
             ConvertHT_2_ObjectArray(attr, seriesAttributeInfo)
             ParseDataAttributesResponse = True
         Else
-            ParseDataAttributesResponse = True
+            ParseDataAttributesResponse = False
         End If
     End Function
 
@@ -2160,7 +2163,7 @@ endOfCategories:
         End If
 
         Dim dataTableColumns As New List(Of String)
-        Dim result As JObject = JObject.Parse(Encoding.ASCII.GetString(content))
+        Dim result As JObject = JObject.Parse(Encoding.UTF8.GetString(content))
         ' response.total is the full match count reported by the API, which can exceed the number
         ' of rows in this reply.
         apiResultCount = result("response")("total")
@@ -2251,9 +2254,14 @@ endOfCategories:
         End If
         '
         ParseDataAttributesResponse(content, attributesFromIdHT, attr)
-        Dim result As JObject = JObject.Parse(Encoding.ASCII.GetString(content))
+        Dim result As JObject = JObject.Parse(Encoding.UTF8.GetString(content))
 
-        Dim dataarray As JToken = result("response")("data")
+        Dim dataarray As JToken = result("response")?("data")
+        ' A reply without data, such as an error reply, has nothing to read.
+        If dataarray Is Nothing Then
+            ParseDataResponse = False
+            Exit Function
+        End If
         Dim index As Integer = 0
         Dim dataType As String = attributesFromIdHT.Item("datatype")
         Dim freq As String = attributesFromIdHT.Item("freq")
@@ -2355,6 +2363,7 @@ endOfCategories:
                         ' A stream that ends before Content-Length bytes have arrived returns
                         ' False, and the partial content is not cached.
                         If (nlast = 0) Then
+                            istrm.Close()
                             FetchUrl = False
                             Exit Function
                         End If
@@ -2417,7 +2426,7 @@ endOfCategories:
             Exit Function
         End If
 
-        Dim result As JObject = JObject.Parse(Encoding.ASCII.GetString(content))
+        Dim result As JObject = JObject.Parse(Encoding.UTF8.GetString(content))
         Dim facetarray As JToken = result("response")("facets")
 
         ' id is required on every facet, while name is optional and stays unset when absent.

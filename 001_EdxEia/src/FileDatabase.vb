@@ -24,8 +24,13 @@ Public Class FileDatabase
         tokenizer.AttachToFile(filePath, "")
         parser = New EiaParser(tokenizer)
         ' This scan runs before any read or search. It also fills the two duplicate counts that
-        ' GetAttributes reports.
-        parser.ScanBulkFile(True, duplicateSeriesCount, duplicateCategoryCount)
+        ' GetAttributes reports. A scan that fails lets the file go before the error is passed on.
+        Try
+            parser.ScanBulkFile(True, duplicateSeriesCount, duplicateCategoryCount)
+        Catch
+            tokenizer.Detach()
+            Throw
+        End Try
     End Sub
 
     Public Sub Close() Implements EViewsEdx.IDatabase.Close

@@ -108,6 +108,7 @@ Public Class ServerDatabase
                         Throw New COMException("unexpected reply from server", -2147219387)
                     End If
                 End If
+                Throw New COMException("unexpected reply from server", -2147219387)
             ElseIf mAPIVersion = ApiVersion.APIv2 Then
                 If Not parser.ParseDataResponse(data, routeData, vals, ids, attr) Then
                     Throw New COMException("No available data.", -2147219387)
@@ -143,6 +144,8 @@ Public Class ServerDatabase
             Dim rInfo As EiaRouteFilters = Nothing
             If parser.FetchUrl(metaUrl, data, True) Then
                 rInfo = parser.ParseRouteInformationResponse(data)
+            Else
+                Throw New COMException("unable to fetch route information from server", -2147219387)
             End If
 
             ' route information
@@ -229,8 +232,11 @@ Public Class ServerDatabase
                         Throw New COMException("unexpected reply from server", -2147219387)
                     End If
                 End If
+                Throw New COMException("unexpected reply from server", -2147219387)
             ElseIf mAPIVersion = ApiVersion.APIv2 Then
-                parser.ParseDataAttributesResponse(data, routeData, attr)
+                If Not parser.ParseDataAttributesResponse(data, routeData, attr) Then
+                    Throw New COMException("No available data.", -2147219387)
+                End If
             End If
         Else
             Throw New COMException("unable to fetch series information from server", -2147219387)
@@ -454,7 +460,7 @@ Public Class ServerDatabase
         ' Sent to the server and given to the parser to work out the page count. On a failed fetch
         ' the ByRef results keep their old values.
         Dim rowsPerPage As Integer = 16
-        Dim url As String = "https://" & serverUrl & "/search/?search_term=" & vSearchTerm & "&search_value=""" & vKeywords & """&rows_per_page=" & rowsPerPage & "&page_num=" & pageNumber & "&api_key=" & mAPIKey
+        Dim url As String = "https://" & serverUrl & "/search/?search_term=" & vSearchTerm & "&search_value=""" & Uri.EscapeDataString(vKeywords) & """&rows_per_page=" & rowsPerPage & "&page_num=" & pageNumber & "&api_key=" & mAPIKey
 
         Dim data As Byte() = Nothing
         If parser.FetchUrl(url, data, True) Then

@@ -7,7 +7,7 @@ Imports System.Runtime.InteropServices
 ''' </summary>
 <ProgId("EdxEia.ServerDatabaseManagerV1")>
 <ClassInterface(ClassInterfaceType.None)>
-<ComVisible(False)>
+<ComVisible(True)>
 Public Class ServerDatabaseManager
     Implements EViewsEdx.IDatabaseManager
 

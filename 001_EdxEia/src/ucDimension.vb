@@ -60,6 +60,7 @@ Public Class ucDimension
             End If
         Next
 
+        g.Dispose()
         senderComboBox.DropDownWidth = tWidth
     End Sub
 

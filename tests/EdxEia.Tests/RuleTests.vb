@@ -5,6 +5,7 @@ Imports Xunit
 Public Class RuleTests
     Private Const S1 As String = "{""series_id"":""X.W"",""name"":""weekly"",""f"":""4"",""start"":""20240105"",""end"":""20240112"",""data"":[[""20240112"",2],[""20240105"",1]]}"
     Private Const S2 As String = "{""series_id"":""X.Q"",""name"":""quarterly"",""f"":""Q"",""start"":""20231"",""end"":""20232"",""data"":[[""2023Q2"",""NA""],[""2023Q1"",null]]}"
+    Private Const S3 As String = "{""series_id"":""X.HL"",""f"":""HL"",""start"":""20240105T01-05"",""end"":""20240105T02-05"",""data"":[[""20240105T02-05"",2],[""20240105T01-05"",1]]}"
     Private Const C0 As String = "{""category_id"":7,""parent_category_id"":null,""name"":""Root"",""childseries"":[""X.W""]}"
 
     <Fact>
@@ -23,6 +24,24 @@ Public Class RuleTests
         Open(SamplePath).ReadObject("ELEC.GEN.ALL-US-99.M", "", attr, vals, ids)
         Assert.Equal("2023M01", AttrValue(attr, "start"))
         Assert.Equal("2023M06", AttrValue(attr, "end"))
+        ' local hourly periods move to UTC once, also when the attributes are read after the values
+        Dim hl As IDatabase = Open(BulkFile(S3))
+        hl.ReadObject("X.HL", "", attr, vals, ids)
+        Assert.Equal("2024-01-05 07:00", ids(0))
+        hl.ReadObjectAttributes("X.HL", "", attr)
+        Assert.Equal("2024-01-05 06:00", AttrValue(attr, "start"))
+    End Sub
+
+    <Fact>
+    Public Sub SelectedIdsMapToTheirSeries()
+        Dim r As New JsonReader()
+        r.AttachToData(Text.Encoding.ASCII.GetBytes(S1 & S2), "")
+        Dim p As New EdxEia.EiaParser(r)
+        p.ScanBulkFile(True, 0, 0)
+        Dim e As IDictionaryEnumerator = p.GetSelectedSeriesHT(New Hashtable From {{"X.Q", True}})
+        Assert.True(e.MoveNext())
+        Assert.Equal("X.Q", e.Key)
+        Assert.Equal("quarterly", CType(e.Value, EdxEia.EiaSeriesInfo).description)
     End Sub
 
     <Fact>

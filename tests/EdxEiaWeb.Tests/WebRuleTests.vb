@@ -68,6 +68,39 @@ Public Class WebRuleTests
         Dim ex As COMException = Assert.Throws(Of COMException)(Sub() wrong.ReadObject("ELEC.PRICE.CO-RES.A", "", attr, vals, ids))
         Assert.Equal(-2147219387, ex.ErrorCode)
         Assert.Contains("api_key", ex.Message)
+        ' a v1 reply that is not one JSON object is an error, not an empty read
+        Dim url As String = "https://" & HostPort & "/eia/series/?series_id=BUSY.A&api_key=" & Key
+        Dim busy As Byte() = Encoding.ASCII.GetBytes("<html>busy</html>")
+        EdxEia.EiaParser.URLCache(url) = New EdxEia.EiaParser.URLCacheElem(busy)
+        EdxEia.EiaParser.URLCache(url & "&num=0") = New EdxEia.EiaParser.URLCacheElem(busy)
+        Assert.Equal(-2147219387, HResult(Sub() db.ReadObject("BUSY.A", "", attr, vals, ids)))
+        Assert.Equal(-2147219387, HResult(Sub() db.ReadObjectAttributes("BUSY.A", "", attr)))
+        ' v2: an unknown series id, a route that holds other routes, a route that is not there
+        Dim v2 As IDatabase = Open(Manager(True), True)
+        Assert.Equal(-2147219387, HResult(Sub() v2.ReadObjectAttributes("NO.SUCH.SERIES", "", attr)))
+        For Each id In {"NO.SUCH.SERIES", "petroleum!pri__x=1.value.annual", "petroleum!nope__x=1.value.annual"}
+            Assert.Equal(-2147219387, HResult(Sub() v2.ReadObject(id, "", attr, vals, ids)))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub NestedRouteCategoriesKeepTheirOwnIds()
+        Dim p As New EdxEia.EiaParser(New JsonReader())
+        Dim routes = Function(ids As String()) Encoding.ASCII.GetBytes("{""response"":{""routes"":[" &
+            String.Join(",", ids.Select(Function(n) "{""id"":""" & n & """,""name"":""" & n & """}")) & "]}}")
+        Dim parent As Integer, desc As String = Nothing, path As String = Nothing, kids() As Integer = Nothing
+        Dim kidNames() As String = Nothing, names() As String = Nothing, descs() As String = Nothing
+        Dim children = Function(id As Integer) As String()
+                           p.GetCategoryInfo(id, parent, desc, path, kids, kidNames, names, descs)
+                           Return kidNames.OrderBy(Function(n) n).ToArray()
+                       End Function
+        Assert.True(p.ParseDatasetsResponse(routes({"a", "b"}), 371))
+        Assert.Equal({"a", "b"}, children(371))
+        Dim ida As Integer = kids(Array.IndexOf(kidNames, "a")), idb As Integer = kids(Array.IndexOf(kidNames, "b"))
+        Assert.True(p.ParseDatasetsResponse(routes({"a1", "a2"}), ida))
+        Assert.True(p.ParseDatasetsResponse(routes({"b1"}), idb))
+        Assert.Equal({"a1", "a2"}, children(ida))
+        Assert.Equal({"b1"}, children(idb))
     End Sub
 
     <Fact>
