@@ -1939,7 +1939,7 @@ endOfCategories:
             Dim parentId As Integer = -1, childDescription As String = Nothing, notes As String = Nothing
             Dim result As JObject = JObject.Parse(Encoding.UTF8.GetString(content))
             Dim datasetsarray As JToken = result("response")("routes")
-            If datasetsarray IsNot Nothing And datasetsarray.Count > 0 Then
+            If datasetsarray IsNot Nothing AndAlso datasetsarray.Count > 0 Then
                 If datasetsarray.Type = JTokenType.Array Then
                     Dim cinfo As EiaCategoryInfo = cachedCategoryInfo.Item(categoryId)
                     If (cinfo Is Nothing) Then
