@@ -1936,7 +1936,7 @@ endOfCategories:
     Public Function ParseDatasetsResponse(content() As Byte, categoryId As Integer) As Boolean
 
         Try
-            Dim parentId As Integer = -1, childDescription As String = Nothing, notes As String = Nothing
+            Dim parentId As Integer = -1, childDescription As String = Nothing
             Dim result As JObject = JObject.Parse(Encoding.UTF8.GetString(content))
             Dim datasetsarray As JToken = result("response")("routes")
             If datasetsarray IsNot Nothing AndAlso datasetsarray.Count > 0 Then

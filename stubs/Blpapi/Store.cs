@@ -107,8 +107,9 @@ namespace Bloomberglp.Blpapi
         // A field is asked for by its mnemonic or by its id.
         public FieldDef Field(string mnemonic)
         {
-            return Fields.FirstOrDefault(f => string.Equals(f.Mnemonic, (mnemonic ?? "").Trim(), StringComparison.OrdinalIgnoreCase)
-                                            || string.Equals(f.Id, (mnemonic ?? "").Trim(), StringComparison.OrdinalIgnoreCase));
+            string name = (mnemonic ?? "").Trim();
+            return Fields.FirstOrDefault(f => string.Equals(f.Mnemonic, name, StringComparison.OrdinalIgnoreCase)
+                                            || string.Equals(f.Id, name, StringComparison.OrdinalIgnoreCase));
         }
 
         /// <summary>Observation dates: weekdays for daily data, month ends for monthly data.</summary>
