@@ -73,6 +73,7 @@ Public Class FrmJobProgress
     End Sub
 
     Private Sub Timer2_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Timer2.Tick
+        If miWorkUnits <> ProgressBar1.Maximum Then ProgressBar1.Maximum = miWorkUnits
 
         ' Counts beyond Maximum are not applied, since ProgressBar.Value throws outside Minimum to
         ' Maximum.
@@ -90,8 +91,9 @@ Public Class FrmJobProgress
 
     Private Sub btnStop_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnStop.Click
         msProgressString = "Cancelling..."
+        Timer1.Enabled = False
         Timer2.Enabled = False
-        If mThrd.IsAlive Then
+        If mThrd IsNot Nothing AndAlso mThrd.IsAlive Then
             mThrd.Abort()
         End If
         mJob.CancelOperation()

@@ -75,6 +75,7 @@ Public Class frmWait
         Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
         results = NOAADownloader.DownloadData(url, downloadData.vRegKey, cancellationToken, msErrorMsg)
         msContents = results
+        msContentType = clsDownloadCache.GetContentType(url)
     End Sub
 
     Private Sub cmdCancel_Click(sender As Object, e As EventArgs) Handles cmdCancel.Click

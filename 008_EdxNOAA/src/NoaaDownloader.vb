@@ -33,8 +33,8 @@ Public Class NOAADownloader
 
             Try
                 response = CType(request.GetResponse(), Net.HttpWebResponse)
-                If response.StatusCode = Net.HttpStatusCode.OK Then
-                    ' break if result was OK
+                If CInt(response.StatusCode) \ 100 = 2 Then
+                    ' break on any success; DownloadData reports a status other than OK
                     Exit While
                 End If
 
@@ -42,6 +42,7 @@ Public Class NOAADownloader
                 Dim eResponse As Net.HttpWebResponse = TryCast(webEx.Response, Net.HttpWebResponse)
                 If eResponse IsNot Nothing AndAlso eResponse.StatusCode = Net.HttpStatusCode.ServiceUnavailable Then
                     ' 503 - Service Unavailable -> Retry
+                    eResponse.Close()
                     request.Abort()
                     response = Nothing
                     retries += 1
@@ -116,6 +117,7 @@ Public Class NOAADownloader
                     ' When retries run out, there is no response object, so the message comes
                     ' from the thrown WebException.
                     errorMessage = CType(ex.Response, Net.HttpWebResponse).StatusDescription
+                    ex.Response.Close()
                 Else
                     errorMessage = ex.Message
                 End If

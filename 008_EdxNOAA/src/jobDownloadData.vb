@@ -41,10 +41,12 @@ Public Class jobDownloadData
 
         Dim lResponse = NOAADownloader.DownloadData(url, mRegistrationKey, cancellationToken, eMsg)
 
-        If eMsg <> "" Then
-            ' Messages from each URL accumulate, separated by two spaces.
-            msErrorMsg = msErrorMsg + "  " + eMsg
-        End If
+        SyncLock (mObj)
+            If eMsg <> "" Then
+                ' Messages from each URL accumulate, separated by two spaces.
+                msErrorMsg = msErrorMsg + "  " + eMsg
+            End If
+        End SyncLock
 
         SyncLock (mObj)
             ' Responses are stored even when empty. A URL listed twice makes Add throw, which ends

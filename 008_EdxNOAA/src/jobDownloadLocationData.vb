@@ -43,6 +43,7 @@ Public Class jobDownloadLocationData
 
             Dim options = New ParallelOptions
             options.MaxDegreeOfParallelism = 5
+            options.CancellationToken = cancellationToken
 
             Parallel.ForEach(murlList, options, Sub(url)
 
@@ -66,9 +67,11 @@ Public Class jobDownloadLocationData
         Dim eMsg As String = ""
 
         Dim lResponse As String = NOAADownloader.DownloadData(url, mRegistrationKey, cancellationToken, eMsg)
-        If eMsg <> "" Then
-            msErrorMsg = msErrorMsg + "  " + eMsg
-        End If
+        SyncLock (mObj)
+            If eMsg <> "" Then
+                msErrorMsg = msErrorMsg + "  " + eMsg
+            End If
+        End SyncLock
         SyncLock (mObj)
             ' Empty and "{}" responses are not stored, so the collection holds only URLs with
             ' results. A repeated URL keeps its first response instead of throwing.

@@ -168,7 +168,7 @@ Public Class jobDownloadStationData
         Dim numCalls As Integer = 1
         Do
             ' DownloadData returns "" on failure. A result count of 0 makes numCalls 0, so the
-            ' loop ends after this single request.
+            ' loop ends after this request, on the first page or a later one.
             Dim text As Object = NOAADownloader.DownloadData(url, mRegistrationKey, Me.cancellationToken, Me.msErrorMsg)
             Dim nResults As Integer = parser.GetResultSetCount(text)
             numCalls = nResults \ Limit
@@ -231,7 +231,7 @@ Public Class jobDownloadStationData
                 End While
             End If
 
-        Loop Until callsMade = numCalls
+        Loop Until callsMade >= numCalls
         RaiseUpdateProgress()
     End Sub
     ''' <summary>
@@ -258,9 +258,7 @@ Public Class jobDownloadStationData
                 RaiseChangeProgressText("Getting results for " & locationId)
 
                 Dim text As String = ""
-                ' Nothing for a CancellationToken is its default value, which can never be
-                ' cancelled, so this loop cannot be stopped through the token.
-                text = NOAADownloader.DownloadData(url, mRegistrationKey, Nothing, Me.msErrorMsg)
+                text = NOAADownloader.DownloadData(url, mRegistrationKey, Me.cancellationToken, Me.msErrorMsg)
 
 
                 ' msContents holds the most recent page only.
@@ -347,7 +345,7 @@ Public Class jobDownloadStationData
                     End While
                 End If
 
-            Loop Until callsMade = numCalls
+            Loop Until callsMade >= numCalls
         Next
         RaiseJobCompleted()
     End Sub

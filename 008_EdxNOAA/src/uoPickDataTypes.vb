@@ -78,7 +78,7 @@ Public Class uoPickDataTypes
             Next
             infoText = "Stations: " & String.Join(", ", aliases.ToArray())
             If infoText.Length > maxInfoLength Then
-                infoText = String.Join(", ", (aliases.ToArray.Take(5))) & "..."
+                infoText = "Stations: " & String.Join(", ", (aliases.ToArray.Take(5))) & "..."
             End If
         Else
             infoText = clsUtil.MakePluralLocationCategoryName(locationCategoryName) & ": " & String.Join(", ", mlocationNames.ToArray())
@@ -297,6 +297,8 @@ Public Class uoPickDataTypes
             dataTable.Rows.Add(row)
         Next
 
+        ' Each run's table replaces the last one, so a run after a cancelled one shows its own results.
+        mds2.Tables.Clear()
         If mds2.Tables.Count = 0 Then
             mds2.Tables.Add(dataTable)
             mdv2 = New DataView(mds2.Tables(0))

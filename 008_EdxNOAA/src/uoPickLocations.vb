@@ -107,6 +107,9 @@ Public Class uoPickLocations
         ' requests.
         locationCategoryId = locationCategoriesHT(LocationCategoriesCB.SelectedItem)
         locationCategoryName = LocationCategoriesCB.SelectedItem.ToString
+        offset = 1
+        pageNumber = 1
+        allLocationsHT.Clear()
 
         UpdateLocations()
         selectedLocationsList.Clear()
@@ -178,7 +181,7 @@ Public Class uoPickLocations
                         End If
                     End If
                     ' Keyed by name, so a name seen again keeps the first id stored for it. The
-                    ' table is never cleared, so it grows across pages and categories.
+                    ' table is cleared when the category changes, so it grows across pages only.
                     If (allLocationsHT(location) Is Nothing) Then
                         allLocationsHT.Add(location, locationId)
                     End If
@@ -325,11 +328,14 @@ Public Class uoPickLocations
         frmJobProgress.StartPosition = FormStartPosition.CenterParent
 
         rc = frmJobProgress.ShowDialog(Me)
+        frmJobProgress.Dispose()
 
         If rc = DialogResult.Cancel Then
             Return False
         ElseIf rc = DialogResult.OK Then
             Timer3.Enabled = False
+            ' Pages that arrived after the last tick are merged now.
+            Timer3_Tick(Me, EventArgs.Empty)
 
             If LocationsListBox.Items.Count = 0 Then
                 If FilterTB.TextLength > 0 Then
@@ -362,6 +368,8 @@ Public Class uoPickLocations
         Dim index As Integer = -1
         Dim locationsHT As Hashtable = New Hashtable
         Dim filterString As String = FilterTB.Text, count As Integer = 0, matches As Hashtable = New Hashtable
+        ' totalPages keeps the unfiltered page count, which the next filter run fetches.
+        Dim matchPages As Integer
 
         For Each entry As DictionaryEntry In locationResponsesStringsHT
             Dim locationsResponse As String = entry.Value
@@ -410,13 +418,13 @@ Public Class uoPickLocations
             pageNumber = 1
             ' Filtered matches are all shown at once, so fewer than Limit matches means one page.
             If matches.Count < Limit Then
-                totalPages = 1
+                matchPages = 1
             ElseIf matches.Count Mod Limit > 0 Then
-                totalPages = matches.Count \ Limit + 1
+                matchPages = matches.Count \ Limit + 1
             Else
-                totalPages = matches.Count \ Limit
+                matchPages = matches.Count \ Limit
             End If
-            TotalPagesTB.Text = pageNumber & "/" & totalPages
+            TotalPagesTB.Text = pageNumber & "/" & matchPages
 
             UpdateLabel()
         End If

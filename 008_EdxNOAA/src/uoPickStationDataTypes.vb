@@ -292,10 +292,16 @@ Public Class uoPickStationDataTypes
         ' Enabling an already running timer queues no extra tick, so a burst of value changes
         ' leads to one recount in RestoreSelectAllCB.
         Timer2.Enabled = True
+        ' A committed tick reaches the full table too; under Mono CellMouseUp comes before the toggle.
+        If e.ColumnIndex = 0 AndAlso e.RowIndex > -1 Then
+            Dim row As DataRow = stationsDataTable.Rows.Find(New Object() {StationsDataGridView.Rows(e.RowIndex).Cells(1).Value, StationsDataGridView.Rows(e.RowIndex).Cells(4).Value})
+            If row IsNot Nothing Then row.Item("MyCheck") = StationsDataGridView.Rows(e.RowIndex).Cells(0).Value
+        End If
     End Sub
 
 
     Private Sub FilterByText()
+        If mds.Tables.Count = 0 Then Exit Sub
         Dim rows As DataGridViewRowCollection = StationsDataGridView.Rows
         Dim theView As DataView
         theView = New DataView(mds.Tables(0))
@@ -325,10 +331,9 @@ Public Class uoPickStationDataTypes
 
         Dim itemFound As Boolean = False
 
-        For Each row As DataGridViewRow In StationsDataGridView.Rows
-            ' Only rows currently bound to the grid are examined, meaning the current page or the
-            ' filter result.
-            If row.Cells(0).Value Then
+        For Each row As DataRow In stationsDataTable.Rows
+            ' Every row of the table is examined, on every page and whatever the filter shows.
+            If row(0) Then
                 itemFound = True
                 Exit For
             End If
@@ -414,11 +419,11 @@ Public Class uoPickStationDataTypes
         ' step writes its result into.
         wfDB = mfrmParent
         If (okToContinue = MsgBoxResult.Ok) Then
-            For Each row As DataGridViewRow In StationsDataGridView.Rows
-                If row.Cells(0).Value Then
-                    Dim station As String = row.Cells(1).Value
-                    Dim datatype As String = row.Cells(4).Value
-                    Dim location As String = row.Cells(3).Value
+            For Each row As DataRow In stationsDataTable.Rows
+                If row(0) Then
+                    Dim station As String = row(1)
+                    Dim datatype As String = row(4)
+                    Dim location As String = row(3)
 
                     Dim seriesid As String
                     'get the id for seriesSelection
@@ -442,9 +447,9 @@ Public Class uoPickStationDataTypes
                     If Not wfDB.seriesSelected.ContainsKey(seriesid) Then
                         Dim sa As New SeriesAttributes With {
                         .Dataset = String.Format("{0} ({1})", datasetName, datasetId),
-                        .Station = String.Format("{0} ({1})", CStr(row.Cells(1).Value), CStr(row.Cells(2).Value)), ' stationid (stationname)
+                        .Station = String.Format("{0} ({1})", CStr(row(1)), CStr(row(2))), ' stationid (stationname)
                         .Location = String.Format("{0}", location), ' locationid
-                        .DataType = String.Format("{0} ({1})", CStr(row.Cells(4).Value), CStr(row.Cells(5).Value)), ' datatypeid(datatypename)
+                        .DataType = String.Format("{0} ({1})", CStr(row(4)), CStr(row(5))), ' datatypeid(datatypename)
                         .DateStart = startdate.ToShortDateString(),
                         .DateEnd = enddate.ToShortDateString(),
                         .datasetId = datasetId,
@@ -467,7 +472,7 @@ Public Class uoPickStationDataTypes
 
 
     Private Sub CheckBox1_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBox1.CheckedChanged
-        If mbSkipCheckChange Then
+        If mbSkipCheckChange OrElse mds.Tables.Count = 0 Then
             Exit Sub
         End If
 

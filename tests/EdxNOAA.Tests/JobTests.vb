@@ -93,7 +93,7 @@ Public Class JobTests
         Assert.Equal("FIPS:36", CType(pairs("GHCND:USW00094728_PRCP"), jobDownloadStationData.CollInfo).LocationID)
     End Sub
 
-    ''' <summary>Ticks rows of the station × data-type table on its second page, as a click does, then selects them.</summary>
+    ''' <summary>Ticks rows of the station × data-type table on its first and second page, as a click does, then selects them.</summary>
     <Fact>
     Public Sub RowsTickedOnALaterPageAreSelected()
         Dim prefs = Server.Prefs()
@@ -124,6 +124,7 @@ Public Class JobTests
             CType(find("CheckBox1"), CheckBox).Checked = False
             click(0)
             grid.EndEdit()   ' as the grid losing the focus to the page button does
+            Dim firstPage As String = grid.Rows(0).Cells(1).Value & "." & grid.Rows(0).Cells(4).Value & ".GHCND.FIPS:36.20200101"
             CType(find("NextPage"), Button).PerformClick()
             click(0)
             click(1)
@@ -131,7 +132,93 @@ Public Class JobTests
             Assert.Equal({False, True, False}, grid.Rows.Cast(Of DataGridViewRow)().Take(3).Select(Function(r) CBool(r.Cells(0).Value)))
             Dim ticked As String = grid.Rows(1).Cells(1).Value & "." & grid.Rows(1).Cells(4).Value & ".GHCND.FIPS:36.20200101"
             CType(find("btnSelect"), Button).PerformClick()
-            Assert.Equal({ticked}, frm.seriesSelected.Keys)
+            Assert.Equal({firstPage, ticked}.OrderBy(Function(k) k), frm.seriesSelected.Keys.OrderBy(Function(k) k))
+        End Using
+    End Sub
+
+    ''' <summary>Presses Stop on the next job dialog as soon as it shows.</summary>
+    Private Sub StopTheNextJob()
+        Dim timer As New Timer With {.Interval = 10}, pressed As Boolean
+        AddHandler timer.Tick, Sub()
+                                   Dim dialog = Application.OpenForms.OfType(Of FrmJobProgress)().FirstOrDefault(Function(f) f.Visible)
+                                   If dialog Is Nothing OrElse pressed Then Return
+                                   pressed = True
+                                   timer.Stop()
+                                   CType(dialog.Controls.Find("btnStop", True)(0), Button).PerformClick()
+                               End Sub
+        timer.Start()
+    End Sub
+
+    Private Sub WaitFor(done As Func(Of Boolean))
+        Dim sw = Diagnostics.Stopwatch.StartNew()
+        While Not done() AndAlso sw.Elapsed.TotalSeconds < 90
+            Windows.Forms.Application.DoEvents()
+        End While
+    End Sub
+
+    <Fact>
+    Public Sub StationTableCanBeToggledAndFilteredAfterACancelledDownload()
+        Dim prefs = Server.Prefs()
+        Dim attrs As New Hashtable From {{"name", "Daily Summaries"}, {"mindate", "2020-01-01"}, {"maxdate", "2024-06-30"}, {"yrsPerQuery", 1}, {"freq", "D"}}
+        Dim types As New List(Of KeyValuePair(Of String, String)) From {New KeyValuePair(Of String, String)("PRCP", "PRCP")}
+        Dim locatedIn As New Hashtable From {{"PRCP", New dataTypeInfo With {.datatypeName = "PRCP", .datatypeNotes = New List(Of String) From {"FIPS:36"}}}}
+        Using frm As New frmSelectFilter("t")
+            Dim pick As New uoPickStationDataTypes(frm, New clsJsonResponseReader(prefs), prefs, "GHCND", attrs, New List(Of String) From {"locationid=FIPS:36"},
+                                                   types, "ST", "State", New List(Of String) From {"New York"}, False, locatedIn)
+            frm.Controls.Add(pick)
+            StopTheNextJob()
+            frm.Show()
+            Dim find = Function(name As String) pick.Controls.Find(name, True)(0)
+            WaitFor(Function() find("CrumbLabel").Text.Contains("Dataset:"))
+            CType(find("CheckBox1"), CheckBox).Checked = False
+            CType(find("btnFilter"), Button).PerformClick()
+            Assert.Equal(0, CType(find("StationsDataGridView"), DataGridView).RowCount)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AllTypesTabShowsTheTypesOfARunAfterACancelledOne()
+        Dim prefs = Server.Prefs()
+        Dim attrs As New Hashtable From {{"name", "Daily Summaries"}, {"mindate", "2020-01-01"}, {"maxdate", "2024-06-30"}, {"yrsPerQuery", 1}, {"freq", "D"}}
+        Using frm As New frmSelectFilter("t")
+            Dim pick As New uoPickDataTypes(frm, New clsJsonResponseReader(prefs), prefs, "GHCND", attrs, New List(Of String) From {"locationid=ZIP:28732", "locationid=ZIP:28801"},
+                                            New List(Of String) From {"Asheville, NC 28732", "Asheville, NC 28801"}, "ZIP", "Zip Code")
+            frm.Controls.Add(pick)
+            frm.Show()
+            Dim find = Function(name As String) pick.Controls.Find(name, True)(0)
+            Dim tabs As TabControl = find("DataTypesTabControl")
+            WaitFor(Function() CType(find("DataGridViewCommon"), DataGridView).RowCount > 0)
+            StopTheNextJob()
+            tabs.SelectedTab = find("AllTab")
+            tabs.SelectedTab = find("CommonTab")
+            tabs.SelectedTab = find("AllTab")
+            Dim shown = CType(find("DataGridViewAll"), DataGridView).Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(1).Value))
+            Assert.Contains("AWND", shown)
+            Assert.Contains("TMAX", shown)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LocationFiltersSearchEveryPageAndACategoryOpensOnItsFirstPage()
+        Dim prefs = Server.Prefs()
+        Using frm As New frmSelectFilter("t")
+            Dim pick As New uoPickLocations(frm, New clsJsonResponseReader(prefs), prefs, "GHCND", New Hashtable From {{"name", "Daily Summaries"}})
+            frm.Controls.Add(pick)
+            frm.Show()
+            Dim find = Function(name As String) pick.Controls.Find(name, True)(0)
+            Dim categories As ComboBox = find("LocationCategoriesCB"), list As CheckedListBox = find("LocationsListBox")
+            categories.SelectedItem = "Zip Code"
+            For Each place In {"Asheville", "Raleigh"}
+                find("FilterTB").Text = place
+                CType(find("btnFilter"), Button).PerformClick()
+                Assert.Equal(199, list.Items.Count)
+            Next
+            find("FilterTB").Text = ""
+            CType(find("LastPage"), Button).PerformClick()
+            Assert.Equal("3/3", find("TotalPagesTB").Text)
+            categories.SelectedItem = "State"
+            Assert.Equal({"California", "New York", "North Carolina"}, list.Items.Cast(Of String)())
+            Assert.Equal("1/1", find("TotalPagesTB").Text)
         End Using
     End Sub
 

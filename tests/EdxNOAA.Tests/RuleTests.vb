@@ -98,4 +98,36 @@ Public Class RuleTests
         Assert.Equal({"K1", "K1"}, tokens)
     End Sub
 
+    <Fact>
+    Public Sub PagingEndsWhenALaterPageFails()
+        Dim port As Integer = 20001 + Process.GetCurrentProcess().Id Mod 20000
+        Dim listener As New HttpListener
+        listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
+        listener.Start()
+        Dim serve = Tasks.Task.Run(Sub()
+                                       While listener.IsListening
+                                           Dim ctx = listener.GetContext()
+                                           If ctx.Request.Url.Query.Contains("offset=") Then
+                                               ctx.Response.StatusCode = 500
+                                           Else
+                                               Dim body = Text.Encoding.UTF8.GetBytes("{""metadata"":{""resultset"":{""offset"":1,""count"":1500,""limit"":1000}},""results"":[{""id"":""S:1"",""name"":""One""}]}")
+                                               ctx.Response.OutputStream.Write(body, 0, body.Length)
+                                           End If
+                                           ctx.Response.Close()
+                                       End While
+                                   End Sub)
+        Dim types As New Hashtable From {{"PRCP", New dataTypeInfo With {.datatypeName = "PRCP", .datatypeNotes = New List(Of String) From {"FIPS:36"}}}}
+        Dim urls As New List(Of String) From {"http://127.0.0.1:" & port & "/stations?limit=1000&locationid=FIPS:36&datatypeid=PRCP"}
+        For Each sequential In {False, True}
+            Dim pairs As New Collection
+            Dim job As New jobDownloadStationData(pairs, 1, "t", "ST", New clsJsonResponseReader(Prefs()), Prefs(), "GHCND",
+                                                  New List(Of KeyValuePair(Of String, String)), urls, Token, types)
+            Dim run = Tasks.Task.Run(Sub() If sequential Then job.DownloadTask2(Nothing) Else job.DownloadTask(Nothing))
+            Assert.True(run.Wait(TimeSpan.FromSeconds(30)))
+            Assert.True(pairs.Contains("S:1_PRCP"))
+            Assert.NotEqual("", job.GetErrorMsg())
+        Next
+        listener.Stop()
+    End Sub
+
 End Class
