@@ -3,7 +3,7 @@ Imports System.Threading
 
 ''' <summary>
 ''' The rules the jobs rest on: series ids and date chunks, the reply parsers, the download cache
-''' and the retry.
+''' and the retry, and paging that ends when a page fails.
 ''' </summary>
 Public Class RuleTests
 
