@@ -296,6 +296,9 @@ Public Class uoPickLocations
             offset = offset + Limit
 
         Next
+        ' Paging after the filter text is cleared starts again from the first page.
+        offset = 1
+        pageNumber = 1
 
         ' While the job dialog is open, Timer3 collects the downloaded pages from
         ' locationResponsesStringsHT every 500 ms and fills the list as they arrive.

@@ -214,8 +214,9 @@ Public Class JobTests
                 Assert.Equal(199, list.Items.Count)
             Next
             find("FilterTB").Text = ""
-            CType(find("LastPage"), Button).PerformClick()
-            Assert.Equal("3/3", find("TotalPagesTB").Text)
+            CType(find("NextPage"), Button).PerformClick()
+            Assert.Equal("2/3", find("TotalPagesTB").Text)
+            Assert.Equal(1000, list.Items.Count)
             categories.SelectedItem = "State"
             Assert.Equal({"California", "New York", "North Carolina"}, list.Items.Cast(Of String)())
             Assert.Equal("1/1", find("TotalPagesTB").Text)
