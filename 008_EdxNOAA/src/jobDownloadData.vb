@@ -46,9 +46,6 @@ Public Class jobDownloadData
                 ' Messages from each URL accumulate, separated by two spaces.
                 msErrorMsg = msErrorMsg + "  " + eMsg
             End If
-        End SyncLock
-
-        SyncLock (mObj)
             ' Responses are stored even when empty. A URL listed twice makes Add throw, which ends
             ' the loop through the handler below.
             mColl.Add(url, lResponse)

@@ -71,8 +71,6 @@ Public Class jobDownloadLocationData
             If eMsg <> "" Then
                 msErrorMsg = msErrorMsg + "  " + eMsg
             End If
-        End SyncLock
-        SyncLock (mObj)
             ' Empty and "{}" responses are not stored, so the collection holds only URLs with
             ' results. A repeated URL keeps its first response instead of throwing.
             If lResponse.Length > 0 AndAlso lResponse <> "{}" AndAlso Not mColl.ContainsKey(url) Then

@@ -299,11 +299,9 @@ Public Class uoPickDataTypes
 
         ' Each run's table replaces the last one, so a run after a cancelled one shows its own results.
         mds2.Tables.Clear()
-        If mds2.Tables.Count = 0 Then
-            mds2.Tables.Add(dataTable)
-            mdv2 = New DataView(mds2.Tables(0))
-            mdv2.Sort = "DataTypeId"
-        End If
+        mds2.Tables.Add(dataTable)
+        mdv2 = New DataView(mds2.Tables(0))
+        mdv2.Sort = "DataTypeId"
 
         DataGridViewAll.DataSource = mdv2
 

@@ -97,7 +97,7 @@ Public Class JobTests
     <Fact>
     Public Sub RowsTickedOnALaterPageAreSelected()
         Dim prefs = Server.Prefs()
-        Dim attrs As New Hashtable From {{"name", "Daily Summaries"}, {"mindate", "2020-01-01"}, {"maxdate", "2024-06-30"}, {"yrsPerQuery", 10}, {"freq", "D"}}
+        Dim attrs = DailySummaries()
         Dim types As New List(Of KeyValuePair(Of String, String)), locatedIn As New Hashtable
         For Each t In {"PRCP", "SNOW"}
             types.Add(New KeyValuePair(Of String, String)(t, t))
@@ -110,10 +110,7 @@ Public Class JobTests
             frm.Show()
             Dim find = Function(name As String) pick.Controls.Find(name, True)(0)
             Dim grid As DataGridView = find("StationsDataGridView")
-            Dim sw = Diagnostics.Stopwatch.StartNew()
-            While grid.RowCount < 1000 AndAlso sw.Elapsed.TotalSeconds < 60
-                Windows.Forms.Application.DoEvents()
-            End While
+            WaitFor(Function() grid.RowCount >= 1000)
             Dim click = Sub(row As Integer)
                             Dim r = grid.GetCellDisplayRectangle(0, row, False)
                             For Each m In {"OnMouseDown", "OnMouseUp", "OnMouseClick"}
@@ -149,6 +146,11 @@ Public Class JobTests
         timer.Start()
     End Sub
 
+    ''' <summary>The attributes the search panel keeps for the daily dataset; its years fit one query, so Select asks for no range.</summary>
+    Private Function DailySummaries() As Hashtable
+        Return New Hashtable From {{"name", "Daily Summaries"}, {"mindate", "2020-01-01"}, {"maxdate", "2024-06-30"}, {"yrsPerQuery", 10}, {"freq", "D"}}
+    End Function
+
     Private Sub WaitFor(done As Func(Of Boolean))
         Dim sw = Diagnostics.Stopwatch.StartNew()
         While Not done() AndAlso sw.Elapsed.TotalSeconds < 90
@@ -159,7 +161,7 @@ Public Class JobTests
     <Fact>
     Public Sub StationTableCanBeToggledAndFilteredAfterACancelledDownload()
         Dim prefs = Server.Prefs()
-        Dim attrs As New Hashtable From {{"name", "Daily Summaries"}, {"mindate", "2020-01-01"}, {"maxdate", "2024-06-30"}, {"yrsPerQuery", 1}, {"freq", "D"}}
+        Dim attrs = DailySummaries()
         Dim types As New List(Of KeyValuePair(Of String, String)) From {New KeyValuePair(Of String, String)("PRCP", "PRCP")}
         Dim locatedIn As New Hashtable From {{"PRCP", New dataTypeInfo With {.datatypeName = "PRCP", .datatypeNotes = New List(Of String) From {"FIPS:36"}}}}
         Using frm As New frmSelectFilter("t")
@@ -179,7 +181,7 @@ Public Class JobTests
     <Fact>
     Public Sub AllTypesTabShowsTheTypesOfARunAfterACancelledOne()
         Dim prefs = Server.Prefs()
-        Dim attrs As New Hashtable From {{"name", "Daily Summaries"}, {"mindate", "2020-01-01"}, {"maxdate", "2024-06-30"}, {"yrsPerQuery", 1}, {"freq", "D"}}
+        Dim attrs = DailySummaries()
         Using frm As New frmSelectFilter("t")
             Dim pick As New uoPickDataTypes(frm, New clsJsonResponseReader(prefs), prefs, "GHCND", attrs, New List(Of String) From {"locationid=ZIP:28732", "locationid=ZIP:28801"},
                                             New List(Of String) From {"Asheville, NC 28732", "Asheville, NC 28801"}, "ZIP", "Zip Code")
