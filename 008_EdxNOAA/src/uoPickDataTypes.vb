@@ -624,8 +624,7 @@ Public Class uoPickDataTypes
     ''' row index as text, so CellBeginEdit can test membership by index.
     ''' </summary>
     Private Sub DataGridViewAll_CellMouseDown(sender As Object, e As DataGridViewCellMouseEventArgs) Handles DataGridViewAll.CellMouseDown
-        Dim hti As DataGridView.HitTestInfo = Me.DataGridViewAll.HitTest(e.X, e.Y)
-        If e.Button = MouseButtons.Left AndAlso hti.ColumnIndex = 0 Then
+        If e.Button = MouseButtons.Left AndAlso e.ColumnIndex = 0 Then
             mSelectedRows.Clear()
             For Each selectedRow As DataGridViewRow In Me.DataGridViewAll.SelectedRows
                 mSelectedRows.Add(selectedRow, CStr(selectedRow.Index))
@@ -702,8 +701,7 @@ Public Class uoPickDataTypes
     End Sub
 
     Private Sub DataGridViewCommon_CellMouseDown(sender As Object, e As DataGridViewCellMouseEventArgs) Handles DataGridViewCommon.CellMouseDown
-        Dim hti As DataGridView.HitTestInfo = Me.DataGridViewCommon.HitTest(e.X, e.Y)
-        If e.Button = MouseButtons.Left AndAlso hti.ColumnIndex = 0 Then
+        If e.Button = MouseButtons.Left AndAlso e.ColumnIndex = 0 Then
             mSelectedRows.Clear()
             For Each selectedRow As DataGridViewRow In Me.DataGridViewCommon.SelectedRows
                 mSelectedRows.Add(selectedRow, CStr(selectedRow.Index))

@@ -785,10 +785,8 @@ Public Class uoPickStationDataTypes
     End Sub
 
     Private Sub StationsDataGridView_CellMouseDown(sender As Object, e As DataGridViewCellMouseEventArgs) Handles StationsDataGridView.CellMouseDown
-        Dim hti As DataGridView.HitTestInfo = StationsDataGridView.HitTest(e.X, e.Y)
-
         ' Toggle checkbox on click if click on a checkbox cell
-        If e.Button = MouseButtons.Left AndAlso hti.ColumnIndex = 0 Then
+        If e.Button = MouseButtons.Left AndAlso e.ColumnIndex = 0 Then
 
             ' Inverting because about to get CellBeginEdit
             ' Need to save off the selected rows so they can be reselected during the cell edit
@@ -808,10 +806,8 @@ Public Class uoPickStationDataTypes
         mSelectedRows.Clear()
     End Sub
     Private Sub StationsDataGridView_CellMouseUp(sender As Object, e As DataGridViewCellMouseEventArgs) Handles StationsDataGridView.CellMouseUp
-        Dim hti As DataGridView.HitTestInfo = StationsDataGridView.HitTest(e.X, e.Y)
-
         ' Toggle checkbox on click if click on a checkbox cell
-        If e.Button = MouseButtons.Left AndAlso hti.ColumnIndex = 0 AndAlso e.RowIndex > -1 Then
+        If e.Button = MouseButtons.Left AndAlso e.ColumnIndex = 0 AndAlso e.RowIndex > -1 Then
             ' Need to update the stationsDataTable because it is updated when grid is sorted, 
             ' but grid is not updated when stationsDataTable is sorted (??)
             Dim dta As Boolean = StationsDataGridView.Rows(e.RowIndex).Cells(0).Value
