@@ -16,16 +16,15 @@ Public Class jsondataRequest
         endyear = endyr
         ' Inclusive window: an end year of 2023 gives a start year of 2004. A non-numeric end year
         ' makes CDbl throw.
-        Dim a As Integer = CInt(CDbl(endyr) - totalYearsOfData + 1)
-        startyear = a.ToString()
+        startyear = CInt(CDbl(endyr) - totalYearsOfData + 1).ToString()
     End Sub
 End Class
 Public Class BLSSeriesInfo
-        Public seriesId As String
-        Public seriesDescr As String
-        Public seriesName As String
-        Public seriesFreq As String
-        Public startText As String
-        Public endText As String
-        Private serverUrl As String
-    End Class
+    Public seriesId As String
+    Public seriesDescr As String
+    Public seriesName As String
+    Public seriesFreq As String
+    Public startText As String
+    Public endText As String
+    Private serverUrl As String
+End Class

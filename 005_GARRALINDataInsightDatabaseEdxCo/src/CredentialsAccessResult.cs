@@ -1,3 +1,0 @@
-namespace GARRALIN.DataInsight.Database.Edx.Contracts
-{
-}
