@@ -26,12 +26,11 @@ namespace GARRALIN.DataInsight.Database.Edx.Contracts
         /// </summary>
         public ICredentials Copy()
         {
-            var copy = new Credentials
+            return new Credentials
             {
                 Login = Login,
                 Password = Password,
             };
-            return copy;
         }
     }
 }
