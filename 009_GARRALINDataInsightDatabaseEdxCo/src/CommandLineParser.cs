@@ -37,10 +37,10 @@ namespace GARRALIN.DataInsight.Database.Edx.Configuration
 			if (commandLine != null)
 			{
 				List<string> commandLineParams = GetCommandLineParameters(commandLine.Trim());
-				parameters.Credentials.Login = GetSwitchValue(commandLineParams, "-u");
-				parameters.Credentials.Password = GetSwitchValue(commandLineParams, "-p");
-				parameters.RunApplicationAsInactive = FindSwitch(commandLineParams, "/inactive") >= 0;
-				parameters.CloseApplication = FindSwitch(commandLineParams, "/close") >= 0;
+				parameters.Credentials.Login = GetSwitchValue(commandLineParams, CommandLineSwitches.User);
+				parameters.Credentials.Password = GetSwitchValue(commandLineParams, CommandLineSwitches.Password);
+				parameters.RunApplicationAsInactive = FindSwitch(commandLineParams, CommandLineSwitches.Inactive) >= 0;
+				parameters.CloseApplication = FindSwitch(commandLineParams, CommandLineSwitches.Close) >= 0;
 			}
 			return parameters;
 		}

@@ -39,20 +39,18 @@ namespace GARRALIN.DataInsight.Database.Edx.Configuration
 
 		public CommonConfig Create()
 		{
-			var proxyConfig = CreateProxyConfig();
 			// A null Environment is left for ToSection to resolve; an unresolved code there is
 			// reported as a warning.
-			var commonConfig = new CommonConfig
-			                   	{
-			                   		Environment = null, //use a code for an arbitrary environment
-			                   		UseProxy = DefaultUseProxy.ToString(_cultureInfo),
-			                   		DetectProxySettings = DefaultDetectProxySettings.ToString(_cultureInfo),
-			                   		ProxySettings = proxyConfig,
-			                   		Timeout = DefaultTimeout.ToString(_cultureInfo),
-			                   		ConnectionTimeout = DefaultConnectionTimeout.ToString(_cultureInfo),
-			                   		SeriesPerEViewsRead = DefaultSeriesPerEViewsRead.ToString(_cultureInfo)
-			                   	};
-			return commonConfig;
+			return new CommonConfig
+			{
+				Environment = null, //use a code for an arbitrary environment
+				UseProxy = DefaultUseProxy.ToString(_cultureInfo),
+				DetectProxySettings = DefaultDetectProxySettings.ToString(_cultureInfo),
+				ProxySettings = CreateProxyConfig(),
+				Timeout = DefaultTimeout.ToString(_cultureInfo),
+				ConnectionTimeout = DefaultConnectionTimeout.ToString(_cultureInfo),
+				SeriesPerEViewsRead = DefaultSeriesPerEViewsRead.ToString(_cultureInfo)
+			};
 		}
 
 		/// <summary>
@@ -265,19 +263,17 @@ namespace GARRALIN.DataInsight.Database.Edx.Configuration
 		/// </summary>
 		public CommonConfig FromSection(CommonConfigSection configSection)
 		{
-			// A null proxy section is saved as default proxy settings.
-			var proxyConfig = FromProxySection(configSection.ProxySettings);
-			var commonConfig = new CommonConfig
-			                   	{
-			                   		Environment = _environmentHelper.GetConfigCode(configSection.Environment),
-			                   		UseProxy = configSection.UseProxy.ToString(_cultureInfo),
-			                   		DetectProxySettings = configSection.DetectProxySettings.ToString(_cultureInfo),
-			                   		ProxySettings = proxyConfig,
-			                   		Timeout = configSection.Timeout.ToString(_cultureInfo),
-			                   		ConnectionTimeout = configSection.ConnectionTimeout.ToString(_cultureInfo),
-			                   		SeriesPerEViewsRead = configSection.SeriesPerEViewsRead.ToString(_cultureInfo)
-			                   	};
-			return commonConfig;
+			return new CommonConfig
+			{
+				Environment = _environmentHelper.GetConfigCode(configSection.Environment),
+				UseProxy = configSection.UseProxy.ToString(_cultureInfo),
+				DetectProxySettings = configSection.DetectProxySettings.ToString(_cultureInfo),
+				// A null proxy section is saved as default proxy settings.
+				ProxySettings = FromProxySection(configSection.ProxySettings),
+				Timeout = configSection.Timeout.ToString(_cultureInfo),
+				ConnectionTimeout = configSection.ConnectionTimeout.ToString(_cultureInfo),
+				SeriesPerEViewsRead = configSection.SeriesPerEViewsRead.ToString(_cultureInfo)
+			};
 		}
 		
 		private ProxyConfig FromProxySection(ProxyConfigSection proxySection)
@@ -286,16 +282,15 @@ namespace GARRALIN.DataInsight.Database.Edx.Configuration
 			{
 				return CreateProxyConfig();
 			}
-			var proxyConfig = new ProxyConfig
-			                  	{
-			                  		Server = proxySection.Server,
-			                  		Port = proxySection.Port,
-			                  		Username = proxySection.Username,
-			                  		Password = proxySection.Password,
-			                  		EnableProxyRedirect = proxySection.EnableProxyRedirect.ToString(_cultureInfo),
-			                  		DisableKeepAlive = proxySection.DisableKeepAlive.ToString(_cultureInfo)
-			                  	};
-			return proxyConfig;
+			return new ProxyConfig
+			{
+				Server = proxySection.Server,
+				Port = proxySection.Port,
+				Username = proxySection.Username,
+				Password = proxySection.Password,
+				EnableProxyRedirect = proxySection.EnableProxyRedirect.ToString(_cultureInfo),
+				DisableKeepAlive = proxySection.DisableKeepAlive.ToString(_cultureInfo)
+			};
 		}
 		
 		/// <summary>
@@ -303,16 +298,15 @@ namespace GARRALIN.DataInsight.Database.Edx.Configuration
 		/// </summary>
 		private ProxyConfig CreateProxyConfig()
 		{
-			var proxyConfig = new ProxyConfig
-			                  	{
-			                  		Server = string.Empty,
-			                  		Port = string.Empty,
-			                  		Username = string.Empty,
-			                  		Password = string.Empty,
-			                  		EnableProxyRedirect = DefaultEnableProxyRedirect.ToString(_cultureInfo),
-			                  		DisableKeepAlive = DefaultDisableKeepAlive.ToString(_cultureInfo)
-			                  	};
-			return proxyConfig;
+			return new ProxyConfig
+			{
+				Server = string.Empty,
+				Port = string.Empty,
+				Username = string.Empty,
+				Password = string.Empty,
+				EnableProxyRedirect = DefaultEnableProxyRedirect.ToString(_cultureInfo),
+				DisableKeepAlive = DefaultDisableKeepAlive.ToString(_cultureInfo)
+			};
 		}
 
 		/// <summary>

@@ -105,15 +105,13 @@ namespace GARRALIN.DataInsight.Database.Edx.Configuration
         /// </summary>
         public EnvironmentConfig FromSection(EnvironmentConfigSection configSection)
         {
-            var configuration = new EnvironmentConfig()
+            return new EnvironmentConfig()
             {
                 ApplicationName = configSection.ApplicationName,
                 BillingCode = configSection.BillingCode,
                 MagellanApiServiceUrl = configSection.MagellanApiServiceUrl,
                 MagellanProxyServiceUrl = configSection.MagellanProxyServiceUrl
             };
-
-            return configuration;
         }
 
 

@@ -25,9 +25,7 @@ namespace GARRALIN.DataInsight.Database.Edx.Configuration
 		{
 			string codeBase = Assembly.GetExecutingAssembly().CodeBase;
 			string asmDir = Path.GetDirectoryName(codeBase);
-			Uri uri = new Uri(asmDir);
-			asmDir = uri.LocalPath;
-			return asmDir;
+			return new Uri(asmDir).LocalPath;
 		}
 
 		/// <summary>

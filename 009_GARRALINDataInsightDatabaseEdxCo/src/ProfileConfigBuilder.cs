@@ -38,7 +38,7 @@ namespace GARRALIN.DataInsight.Database.Edx.Configuration
                 VisibleColumns = new List<TimeSeriesAttribute>()
             };
 
-            TimeSeriesAttribute visibleColumn;
+            TimeSeriesAttribute columnInOrder;
             if (config.ColumnsOrder != null)
             {
                 foreach (var columnName in config.ColumnsOrder)
@@ -46,9 +46,9 @@ namespace GARRALIN.DataInsight.Database.Edx.Configuration
                     // Parsing ignores case, so "symbol" and "Symbol" both map to the same
                     // attribute. Numeric strings also parse, even when they name no defined
                     // member.
-                    if (System.Enum.TryParse(columnName, true, out visibleColumn))
+                    if (System.Enum.TryParse(columnName, true, out columnInOrder))
                     {
-                        configSection.ColumnsOrder.Add(visibleColumn);
+                        configSection.ColumnsOrder.Add(columnInOrder);
                     }
                     else
                     {
@@ -57,14 +57,14 @@ namespace GARRALIN.DataInsight.Database.Edx.Configuration
                 }
             }
 
-            TimeSeriesAttribute visibleColumnInOrder;
+            TimeSeriesAttribute visibleColumn;
             if (config.VisibleColumns != null)
             {
                 foreach (var columnName in config.VisibleColumns)
                 {
-                    if (System.Enum.TryParse(columnName, true, out visibleColumnInOrder))
+                    if (System.Enum.TryParse(columnName, true, out visibleColumn))
                     {
-                        configSection.VisibleColumns.Add(visibleColumnInOrder);
+                        configSection.VisibleColumns.Add(visibleColumn);
                     }
                     else
                     {
@@ -89,13 +89,11 @@ namespace GARRALIN.DataInsight.Database.Edx.Configuration
                 ? configSection.VisibleColumns.Select(i => i.ToString()).ToArray()
                 : null;
 
-            var configuration = new ProfileConfig
+            return new ProfileConfig
             {
                 ColumnsOrder = configColumnsOrder,
                 VisibleColumns= configVisibleColumns
             };
-
-            return configuration;
         }
 
         /// <summary>
@@ -103,7 +101,7 @@ namespace GARRALIN.DataInsight.Database.Edx.Configuration
         /// </summary>
         private IList<TimeSeriesAttribute> DefaultVisibleColumns()
         {
-            var columns = new List<TimeSeriesAttribute>
+            return new List<TimeSeriesAttribute>
             {
                 TimeSeriesAttribute.Symbol,
                 TimeSeriesAttribute.FrequencyShort,
@@ -113,8 +111,6 @@ namespace GARRALIN.DataInsight.Database.Edx.Configuration
                 TimeSeriesAttribute.LastUpDated,
                 TimeSeriesAttribute.UnitsShort
             };
-
-            return columns;
         }
     }
 }
