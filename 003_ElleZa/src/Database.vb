@@ -337,22 +337,22 @@ Public Class Database
 
     ' Now get the data
     Dim i As Integer
-    Dim p As Integer
+    Dim timeoutCount As Integer
     Dim msgCount As Integer
     Dim eventObj As Bloomberglp.Blpapi.Event
     msgCount = 0
-    p = 0
+    timeoutCount = 0
     Do
-      ' Only consecutive TIMEOUT events add up, because any other event resets p. With an interval
-      ' of 500 and a total of 5000, the eleventh timeout in a row throws.
+      ' Only consecutive TIMEOUT events add up, because any other event resets timeoutCount.
+      ' With an interval of 500 and a total of 5000, the eleventh timeout in a row throws.
       eventObj = manager.session.NextEvent(manager.timeOutInterval)
       If eventObj.Type = Bloomberglp.Blpapi.Event.EventType.TIMEOUT Then
-        p += manager.timeOutInterval
-        If p > manager.timeOutTotal Then
+        timeoutCount += manager.timeOutInterval
+        If timeoutCount > manager.timeOutTotal Then
           Throw New System.Runtime.InteropServices.COMException(manager.timeOutMessage, -2147219387)
         End If
       Else
-        p = 0
+        timeoutCount = 0
       End If
 
       If eventObj.Type = Bloomberglp.Blpapi.Event.EventType.PARTIAL_RESPONSE Or
@@ -914,20 +914,20 @@ Public Class Database
       manager.session.SendRequest(request, Nothing)
 
       ' Read the data for non-intraday values
-      Dim p As Integer
+      Dim timeoutCount As Integer
       Dim eventObj As Bloomberglp.Blpapi.Event
       Dim fieldNotFound As Boolean
       fieldNotFound = False
-      p = 0
+      timeoutCount = 0
       Do
         eventObj = manager.session.NextEvent(manager.timeOutInterval)
         If eventObj.Type = Bloomberglp.Blpapi.Event.EventType.TIMEOUT Then
-          p += manager.timeOutInterval
-          If p > manager.timeOutTotal Then
+          timeoutCount += manager.timeOutInterval
+          If timeoutCount > manager.timeOutTotal Then
             Throw New System.Runtime.InteropServices.COMException(manager.timeOutMessage, -2147219387)
           End If
         Else
-          p = 0
+          timeoutCount = 0
         End If
 
         If eventObj.Type = Bloomberglp.Blpapi.Event.EventType.PARTIAL_RESPONSE Or
@@ -1112,20 +1112,20 @@ Public Class Database
       Dim vallist As New Collections.ArrayList()
       Dim i As Integer
       Dim totalElements As Integer
-      Dim p As Integer
+      Dim timeoutCount As Integer
       msgCount = 0
       totalElements = 0
       Dim eventObj As Bloomberglp.Blpapi.Event
-      p = 0
+      timeoutCount = 0
       Do
         eventObj = manager.session.NextEvent(manager.timeOutInterval)
         If eventObj.Type = Bloomberglp.Blpapi.Event.EventType.TIMEOUT Then
-          p += manager.timeOutInterval
-          If p > manager.timeOutTotal Then
+          timeoutCount += manager.timeOutInterval
+          If timeoutCount > manager.timeOutTotal Then
             Throw New System.Runtime.InteropServices.COMException(manager.timeOutMessage, -2147219387)
           End If
         Else
-          p = 0
+          timeoutCount = 0
         End If
 
         If eventObj.Type = Bloomberglp.Blpapi.Event.EventType.PARTIAL_RESPONSE Or
@@ -1233,17 +1233,17 @@ Public Class Database
 
     Dim eventObj As Bloomberglp.Blpapi.Event
     currentSearchResult = -1
-    Dim p As Integer
-    p = 0
+    Dim timeoutCount As Integer
+    timeoutCount = 0
     Do
       eventObj = manager.session.NextEvent(manager.timeOutInterval)
       If eventObj.Type = Bloomberglp.Blpapi.Event.EventType.TIMEOUT Then
-        p += manager.timeOutInterval
-        If p > manager.timeOutTotal Then
+        timeoutCount += manager.timeOutInterval
+        If timeoutCount > manager.timeOutTotal Then
           Throw New System.Runtime.InteropServices.COMException(manager.timeOutMessage, -2147219387)
         End If
       Else
-        p = 0
+        timeoutCount = 0
       End If
 
       If eventObj.Type = Bloomberglp.Blpapi.Event.EventType.PARTIAL_RESPONSE Or
