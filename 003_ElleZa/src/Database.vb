@@ -338,9 +338,9 @@ Public Class Database
     ' Now get the data
     Dim i As Integer
     Dim timeoutCount As Integer
-    Dim msgCount As Integer
+    Dim rowCount As Integer
     Dim eventObj As Bloomberglp.Blpapi.Event
-    msgCount = 0
+    rowCount = 0
     timeoutCount = 0
     Do
       ' Only consecutive TIMEOUT events add up, because any other event resets timeoutCount.
@@ -410,7 +410,7 @@ Public Class Database
 
                 ' This is the number of rows filled. It is reset for each security element, and
                 ' attr is reallocated each time, so only the last security's fields remain.
-                msgCount = numValues
+                rowCount = numValues
 
                 ' The table gets three more rows than the response has fields.
                 ' ReadObjectAttributes uses them for freq, start and end, and SetAttribute for
@@ -606,11 +606,11 @@ Public Class Database
       srcStartdate = Nothing
     End If
 
-    Dim latativeEndDate As Object = GetAttribute(attr, "LAST_UPDATE_DT")
-    If latativeEndDate IsNot Nothing Then
+    Dim lastUpdateDate As Object = GetAttribute(attr, "LAST_UPDATE_DT")
+    If lastUpdateDate IsNot Nothing Then
       ' LAST_UPDATE_DT arrives as a Date from the reference response, so no string parsing is
       ' needed.
-      srcEndDate = latativeEndDate ' Get the date directly, not as a string to test
+      srcEndDate = lastUpdateDate ' Get the date directly, not as a string to test
     Else
       srcEndDate = Nothing
     End If
@@ -618,17 +618,17 @@ Public Class Database
     ' Helper rows are stripped only while they sit at the end of the table, and the scan stops at
     ' the first user row from the end. For example, 5 user fields followed by 3 helpers give an
     ' 11-row table, this returns 5, and rows 5 to 10 are free for callers to append to.
-    While msgCount > 0
-      If staticFields.Contains(attr(msgCount - 1, 0)) Then ' Remove this element
-        attr(msgCount - 1, 0) = Nothing
-        attr(msgCount - 1, 1) = Nothing
-        msgCount -= 1
+    While rowCount > 0
+      If staticFields.Contains(attr(rowCount - 1, 0)) Then ' Remove this element
+        attr(rowCount - 1, 0) = Nothing
+        attr(rowCount - 1, 1) = Nothing
+        rowCount -= 1
       Else
         Exit While
       End If
     End While
 
-    Return msgCount
+    Return rowCount
   End Function
 
   Public Sub ReadObjectAttributes(ByVal objectId As String,
