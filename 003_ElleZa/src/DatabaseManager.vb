@@ -528,11 +528,11 @@ Public Class DatabaseManager
                             Dim fieldString As String = StripQuotes(quotedFields(i))
                             Dim equalSign As Integer = fieldString.IndexOf("=")
                             If equalSign > 0 Then
-                                Dim fieldStringfield1 As String = Left(fieldString, equalSign)
-                                Dim fieldStringfield2 As String = fieldString.Substring(equalSign + 1)
-                                If IsExcelOption(fieldStringfield1) = False Then
+                                Dim overrideName As String = Left(fieldString, equalSign)
+                                Dim overrideValue As String = fieldString.Substring(equalSign + 1)
+                                If IsExcelOption(overrideName) = False Then
                                     ' A repeated override name makes Hashtable.Add throw.
-                                    overrideTable.Add(fieldStringfield1, fieldStringfield2)
+                                    overrideTable.Add(overrideName, overrideValue)
                                 End If
                             End If
                         Next
@@ -556,11 +556,11 @@ Public Class DatabaseManager
                 If equalSign <= 0 Then
                     Exit While ' no error needed here, because at worst it is just a haywire field name, but we won't treat this as an error through here
                 End If
-                Dim fieldStringfield1 As String = Left(fieldString, equalSign)
-                Dim fieldStringfield2 As String = fieldString.Substring(equalSign + 1)
+                Dim overrideName As String = Left(fieldString, equalSign)
+                Dim overrideValue As String = fieldString.Substring(equalSign + 1)
                 ' Hashtable.Add throws on a repeated name, so giving the same override twice fails
                 ' the parse.
-                overrideTable.Add(fieldStringfield1, fieldStringfield2)
+                overrideTable.Add(overrideName, overrideValue)
                 lastRealCharacter = firstSpace
                 firstSpace = objectId.LastIndexOf(" ", firstSpace - 1)
             End While
