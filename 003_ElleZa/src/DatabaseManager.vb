@@ -780,13 +780,13 @@ Public Class DatabaseManager
 
                         Dim fieldnames As String() = fieldstring.Split(",")
                         For i = 0 To fieldnames.Count - 1
-                            Dim closingBracket As Integer
+                            Dim openBracket As Integer
                             Dim eviewsName As String = fieldnames(i)
                             eviewsName = eviewsName.Trim()
-                            closingBracket = eviewsName.IndexOf("(")
-                            If closingBracket >= 0 And Right(eviewsName, 1) = ")" Then
-                                Dim BloombergName As String = Left(eviewsName, closingBracket).Trim.ToUpper
-                                Dim EviewsAttribute As String = eviewsName.Substring(closingBracket + 1, Len(eviewsName) - closingBracket - 2).Trim
+                            openBracket = eviewsName.IndexOf("(")
+                            If openBracket >= 0 And Right(eviewsName, 1) = ")" Then
+                                Dim BloombergName As String = Left(eviewsName, openBracket).Trim.ToUpper
+                                Dim EviewsAttribute As String = eviewsName.Substring(openBracket + 1, Len(eviewsName) - openBracket - 2).Trim
                                 If Not regex.IsMatch(BloombergName) Then
                                     ' The first bad name shows a message and returns False. When
                                     ' not validating, keys handled before it keep their new lists,
