@@ -382,12 +382,10 @@ Public Class DatabaseManager
     Private Sub LoadDefaultStaticFields()
         If defaultStaticFields Is Nothing Then
             defaultStaticFields = New ArrayList
-            Dim fldNameArray As Object = Nothing
-            defaultStaticFields.Add(fldNameArray)
+            defaultStaticFields.Add(Nothing)
 
             For Each yellowKey In yellowKeys
-                Dim nameArray As Object = Nothing
-                defaultStaticFields.Add(nameArray)
+                defaultStaticFields.Add(Nothing)
             Next
         End If
     End Sub
@@ -663,8 +661,7 @@ Public Class DatabaseManager
             End If
             yellowNum = yellowNum + 1
         Next
-        Dim answer As String = String.Join(";", preferenceList)
-        Return answer
+        Return String.Join(";", preferenceList)
     End Function
 
     Public Function ConfigurePreferences(server As String, username As String, password As String, ByRef prefs As String) As Boolean Implements IDatabaseManager.ConfigurePreferences
@@ -1000,8 +997,7 @@ Public Class DatabaseManager
             Dim yellowKeyName As String = Nothing
             Dim fieldName As String = Nothing
             Dim optionTable As Hashtable = Nothing
-            Dim pattern As String = objectId
-            ParseObjectId(securityName, yellowKeyName, fieldName, optionTable, pattern, "")
+            ParseObjectId(securityName, yellowKeyName, fieldName, optionTable, objectId, "")
             If Len(fieldName) > 0 Then
                 objectId = securityName + " " + fieldName
             Else
@@ -1088,8 +1084,7 @@ Public Class DatabaseManager
                                 Else
                                     ' processing field info
                                     Dim fieldInfo = fieldDataEntry.GetElement("fieldInfo")
-                                    Dim mnemonic = fieldInfo.GetElementAsString("mnemonic")
-                                    outEntry.mnemonic = mnemonic
+                                    outEntry.mnemonic = fieldInfo.GetElementAsString("mnemonic")
                                     outEntry.dataType = fieldInfo.GetElementAsString("datatype")
                                     outEntry.description = fieldInfo.GetElementAsString("description")
                                     outEntry.ftype = fieldInfo.GetElementAsString("ftype")
@@ -1141,9 +1136,8 @@ Public Class DatabaseManager
     End Function
 
     Public Function GetFieldInfo(fieldName As String, includeDocumentation As Boolean) As BloomFieldInfo
-        Dim onefield As String() = {fieldName}
         ' There is only one name, so position 0 holds its entry.
-        GetFieldInfo = GetFieldInfo(onefield, includeDocumentation, True)(0)
+        GetFieldInfo = GetFieldInfo({fieldName}, includeDocumentation, True)(0)
     End Function
 
     Public Function SearchFieldInfo(searchSpec As String, includeYellowKeyText As String, includeFieldType As String, includeDocumentation As Boolean) As ArrayList
@@ -1211,8 +1205,7 @@ Public Class DatabaseManager
                             Else
                                 ' processing field info
                                 Dim fieldInfo = fieldDataEntry.GetElement("fieldInfo")
-                                Dim mnemonic = fieldInfo.GetElementAsString("mnemonic")
-                                outEntry.mnemonic = mnemonic
+                                outEntry.mnemonic = fieldInfo.GetElementAsString("mnemonic")
                                 outEntry.dataType = fieldInfo.GetElementAsString("datatype")
                                 outEntry.description = fieldInfo.GetElementAsString("description")
                                 outEntry.ftype = fieldInfo.GetElementAsString("ftype")
