@@ -812,13 +812,11 @@ Public Class Database
 
       request = manager.GetRefService().CreateRequest("HistoricalDataRequest")
       request.GetElement("securities").AppendValue(bbergSym)
-      Dim rawFieldID As String
-      rawFieldID = "PX_LAST"
 
       ' PX_LAST is the default, and CLOSE is an alias for it. fieldid is also the element name
       ' read from each history row below.
       If Len(fieldid) = 0 Then
-        fieldid = rawFieldID
+        fieldid = "PX_LAST"
       ElseIf fieldid = "CLOSE" Then
         fieldid = "PX_LAST"
       End If
@@ -1222,9 +1220,7 @@ Public Class Database
     sector = manager.lastYellowKeySearch
     ' An empty sector or "All" sends no yellow-key filter.
     If Len(sector) > 0 And sector <> "All" Then
-      Dim filter As String
-      filter = manager.FourLetterYellowKey(sector)
-      instrumentRequest.Set("yellowKeyFilter", "YK_FILTER_" & filter)
+      instrumentRequest.Set("yellowKeyFilter", "YK_FILTER_" & manager.FourLetterYellowKey(sector))
     End If
     instrumentRequest.Set("maxResults", manager.lastMaxItemsReturned)
 
@@ -1292,10 +1288,8 @@ Public Class Database
 
   Public Function SearchByBrowser(browserArgs As Object, ByRef attrNames As String) As Object Implements EViewsEdx.IDatabase.SearchByBrowser
     Dim dialog As New BrowseDialog(manager)
-    Dim dr As DialogResult
 
-    dr = dialog.ShowDialog
-    If dr = Windows.Forms.DialogResult.OK Then
+    If dialog.ShowDialog = Windows.Forms.DialogResult.OK Then
       Dim searchText As String
 
       ' The dialog's choices are stored in the manager. SearchByAttributes reads the sector and
