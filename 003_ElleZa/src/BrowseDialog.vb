@@ -60,11 +60,8 @@ Public Class BrowseDialog
     End Sub
 
     Private Sub fieldBrowseButton_Click(sender As Object, e As EventArgs) Handles fieldBrowseButton.Click
-        Dim j As Integer
-        j = Me.SectorList.SelectedIndex
-
         ' Combo indexes are one past the sector key indexes because "All" is at 0.
-        Dim fdlg As New fieldBrowse(manager, manager.YellowKeyText(j - 1), "All", Me.fieldSpecification.Text)
+        Dim fdlg As New fieldBrowse(manager, manager.YellowKeyText(Me.SectorList.SelectedIndex - 1), "All", Me.fieldSpecification.Text)
 
         ' Call the ShowDialog method to show the dialog box.
 

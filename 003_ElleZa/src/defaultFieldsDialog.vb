@@ -71,8 +71,7 @@ Public Class defaultFieldsDialog
     Private Sub SynchronizeFieldList(newSector As Integer)
         If newSector <> currentSector Then
             If currentSector >= 0 Then
-                Dim retrieved = RetrieveFieldList(False)
-                manager.defaultStaticFields.Item(currentSector) = retrieved
+                manager.defaultStaticFields.Item(currentSector) = RetrieveFieldList(False)
                 If currentSector = 0 Then manager.DoAllListCleanup()
             End If
             currentSector = newSector
