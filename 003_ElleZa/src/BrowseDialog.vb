@@ -81,17 +81,17 @@ Public Class BrowseDialog
     End Sub
 
     Private Sub overrideBrowseButton_Click(sender As Object, e As EventArgs) Handles overrideBrowseButton.Click
-        Dim fastr As String
+        Dim fieldName As String
 
-        fastr = fieldSpecification.Text
-        If Len(fastr) = 0 Then
-            fastr = "PX_LAST"
+        fieldName = fieldSpecification.Text
+        If Len(fieldName) = 0 Then
+            fieldName = "PX_LAST"
         End If
 
         ' The dialog's constructor may take a while, so the wait cursor covers it.
         Me.Cursor = Cursors.WaitCursor
 
-        Dim bdl As New overrideBrowseDialog(manager, fastr, overrideSpecification.Text)
+        Dim bdl As New overrideBrowseDialog(manager, fieldName, overrideSpecification.Text)
 
         Me.Cursor = Cursors.Default
         If bdl.isValid Then
