@@ -130,7 +130,7 @@ Public Class Database
     Dim freqstr As String
     Dim rawfreq As String
     Dim lparen As Integer
-    Dim tempint As Integer
+    Dim prefixLength As Integer
 
     ' The input must hold at least three space-separated parts, "<freq> <start> <end>". The dates
     ' are converted by VB's implicit String to Date conversion. Empty input, or input starting
@@ -155,19 +155,19 @@ Public Class Database
         destFreqSuffix = ""
       End If
 
-      tempint = Len(rawfreq)
+      prefixLength = Len(rawfreq)
 
       ' This finds the longest numeric prefix. "5MIN" gives step 5 and letter "MIN", "12M" gives
       ' step 12 and "M", and "D" with no digits gives step 1.
-      While tempint >= 1
-        If IsNumeric(Left(rawfreq, tempint)) Then Exit While
-        tempint -= 1
+      While prefixLength >= 1
+        If IsNumeric(Left(rawfreq, prefixLength)) Then Exit While
+        prefixLength -= 1
       End While
       Dim freqletter As String
-      freqletter = rawfreq.Substring(tempint)
+      freqletter = rawfreq.Substring(prefixLength)
 
-      If tempint > 0 Then
-        destFreqStep = Left(rawfreq, tempint)
+      If prefixLength > 0 Then
+        destFreqStep = Left(rawfreq, prefixLength)
       Else
         destFreqStep = 1
       End If
