@@ -122,7 +122,7 @@ Public Class frmPickDataset
             ' Rows are matched by name because sorting changes their order; with no match the
             ' grid's default selection stays.
             If row.Cells("DataSetName").Value = lastSelected Then
-                n = row.Index.ToString
+                n = row.Index
                 Me.DataSetsGridView.Rows(n).Selected = True
                 Exit For
             End If
@@ -169,7 +169,7 @@ Public Class frmPickDataset
 
             Me.Hide()
             ' Read back on the next load to reselect this dataset.
-            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\CysaTix", "LastDatasetID", clsUtil.myCStr(mdsInfo.dsName))
+            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\CysaTix", "LastDatasetID", mdsInfo.dsName)
 
             mfrmParent.frmDict.Add(dsp.Name, dsp)
             AddHandler dsp.FormClosed, AddressOf mfrmParent.EndPickers
@@ -215,8 +215,7 @@ Public Class frmPickDataset
                     End Select
                 Next
 
-                Dim s = String.Format("DataSetName like '%{0}%' Or DataSetDescription like '%{0}%'", sb.ToString())
-                dv.RowFilter = s
+                dv.RowFilter = String.Format("DataSetName like '%{0}%' Or DataSetDescription like '%{0}%'", sb.ToString())
             End If
             DataSetsGridView.DataSource = dv
         End If
