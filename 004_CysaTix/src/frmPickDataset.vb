@@ -114,7 +114,7 @@ Public Class frmPickDataset
         DataSetsGridView.Columns.Item(1).ReadOnly = True
         DataSetsGridView.Columns.Item(1).HeaderText = "Description"
 
-        ' widen name column
+        ' widen description column
         DataSetsGridView.Columns.Item(1).AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
 
         Dim n As Integer = 0

@@ -285,8 +285,8 @@ Public Class frmPickSeries
     Private Sub SeriesDataGridView_MouseDown(sender As Object, e As MouseEventArgs) Handles SeriesDataGridView.MouseDown
         Dim hti As DataGridView.HitTestInfo = SeriesDataGridView.HitTest(e.X, e.Y)
         ' If the user clicks on the checkbox, SHIFT-CLICK to select the next set of checkboxes should check
-        ' the following boxes using the latest value in place for the first checbox clicked
-        ' e.ColumnIndex, e.RowIndex give the cell of interest
+        ' the following boxes using the latest value in place for the first checkbox clicked
+        ' hti.ColumnIndex, hti.RowIndex give the cell of interest
         If (e.Button = MouseButtons.Left) Then
             If (hti.ColumnIndex = 0) Then
                 ' If a left click on the checkbox, toggle that box
