@@ -352,7 +352,7 @@ Public Class FredParser
         ' the attribute cache therefore reads as incomplete rather than holding part of a series.
         seriesAttributeBufferCount = -1
         Dim naux As Integer = 0
-        Dim seriesId_Found As Boolean = False
+        Dim seriesIdFound As Boolean = False
         Dim frequency As String = Nothing
         Dim description As String = Nothing
         Dim startText As String = Nothing
@@ -387,7 +387,7 @@ Public Class FredParser
             If val = "id" Then
 
                 ' read name
-                seriesId_Found = True
+                seriesIdFound = True
                 ReadToken()
                 If t <> JsonTokenType.JSON_STRING Then Return False
                 id = CType(val, String)
@@ -620,7 +620,7 @@ Public Class FredParser
 
         ' validate
         '---------
-        If Not seriesId_Found Then
+        If Not seriesIdFound Then
             ' An object without an "id" field is rewound, so the reader stands at that object
             ' again, and the caller gets False.
             j.RewindValue()
@@ -1209,9 +1209,9 @@ Public Class FredParser
             ' A category with attached series is marked here; the loop below then resets every
             ' category anyway.
             If info.parent >= 0 Then
-                Dim _cat As FredCategoryInfo = cachedCategoryInfo(info.parent)
-                If _cat IsNot Nothing Then
-                    _cat.location = -1
+                Dim category As FredCategoryInfo = cachedCategoryInfo(info.parent)
+                If category IsNot Nothing Then
+                    category.location = -1
                 End If
                 info.parent = -1
             End If
@@ -1809,12 +1809,12 @@ Public Class FredParser
         Dim troot As Integer = -1
 
         ' for each category in the table
-        Dim zCatinfo As IDictionaryEnumerator = cachedCategoryInfo.GetEnumerator
-        While zCatinfo.MoveNext
+        Dim e As IDictionaryEnumerator = cachedCategoryInfo.GetEnumerator
+        While e.MoveNext
 
             ' get key and value of category record in table
-            cat = CType(zCatinfo.Key, Integer)
-            catinfo = CType(zCatinfo.Value, FredCategoryInfo)
+            cat = CType(e.Key, Integer)
+            catinfo = CType(e.Value, FredCategoryInfo)
 
             ' loop up tree until we find something with no parent
             Do
@@ -2184,9 +2184,9 @@ Public Class FredParser
         ' already have created it.
         Dim z As IDictionaryEnumerator = TagTable.GetEnumerator
         While z.MoveNext
-            Dim clist As Object = z.Current
-            Dim tag As FredTagInfo = clist.Value
-            If tag.parent = groupId Then list.Add(clist.Key)
+            Dim entry As Object = z.Current
+            Dim tag As FredTagInfo = entry.Value
+            If tag.parent = groupId Then list.Add(entry.Key)
         End While
 
         ' set the limitExceeded status
