@@ -95,14 +95,12 @@ Public Class FredParser
     ' Access buffer containing most recently-read FRED series' attributes
     ' -------------------------------------------------------------------
     Sub ReadSeriesAttributesFromCache(ByRef attr As Object)
-        Dim nattr As Integer
         Dim k As Integer
 
         ' allocate destination attributes array
-        nattr = seriesAttributeBufferCount
         ' The result is an n-by-2 array: names in column 0, values in column 1. It relies on a
         ' completed ReadSeries having set the count, which is -1 before that.
-        ReDim attr(nattr - 1, 1)
+        ReDim attr(seriesAttributeBufferCount - 1, 1)
 
         ' copy attributes
         For k = 0 To seriesAttributeBufferCount - 1
@@ -164,8 +162,7 @@ Public Class FredParser
         While e.MoveNext
             Dim info As FredSeriesInfo = CType(e.Value, FredSeriesInfo)
             If info.parent = category Then
-                Dim key As String = CType(e.Key, String)
-                h.Add(key, info)
+                h.Add(e.Key, info)
             End If
         End While
 
@@ -400,7 +397,7 @@ Public Class FredParser
                 Dim fullFreq As String = CType(val, String)
 
                 ' extract clean value of frequency
-                frequency = CType(val, String)
+                frequency = fullFreq
                 ' The "Bi-Weekly" prefix is rewritten as lower-case "biweekly" and the rest of the
                 ' text is kept, so the ", Ending " rule below still applies. Example: "Bi-Weekly,
                 ' Ending Monday" becomes "biweekly(Monday)".
