@@ -43,7 +43,7 @@ Public Class BrowserControl
     ''' Hides the database window, adds the search panel, then reports the size as "WxH". The size
     ''' is the one recorded at the first SizeChanged, and it is "0x0" if none has fired yet.
     ''' </summary>
-    Private Sub BrowseSelection_Load(sender As Object, e As System.EventArgs) Handles Me.Load
+    Private Sub BrowserControl_Load(sender As Object, e As System.EventArgs) Handles Me.Load
 
         ' Add the search panel
         SendMessage(EViewsEdx.MessageId.HideDbWin)
@@ -96,7 +96,7 @@ Public Class BrowserControl
 
     End Sub
 
-    Private Sub BrowseControl_SizeChanged(sender As Object, e As EventArgs) Handles Me.SizeChanged
+    Private Sub BrowserControl_SizeChanged(sender As Object, e As EventArgs) Handles Me.SizeChanged
 
         ' Only the first non-zero size is kept. While Width stays 0 the capture is retried on the
         ' next change.
@@ -134,7 +134,7 @@ Public Class BrowserControl
 
     End Function
 
-    Private Sub BrowseControl_HandleDestroyed(sender As Object, e As EventArgs) Handles Me.HandleDestroyed
+    Private Sub BrowserControl_HandleDestroyed(sender As Object, e As EventArgs) Handles Me.HandleDestroyed
 
         SendMessage(EViewsEdx.MessageId.Exit)
 

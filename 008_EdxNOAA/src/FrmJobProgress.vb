@@ -10,7 +10,7 @@ Public Class FrmJobProgress
     Private msProgressString As String
     Private miWorkUnits As Integer = 0
 
-    Private Sub FrmDownloadProgress_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub FrmJobProgress_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         ' The first work-unit count comes from the job; ResetProgress may replace it while the job
         ' runs.

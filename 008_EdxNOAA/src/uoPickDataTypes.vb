@@ -62,7 +62,7 @@ Public Class uoPickDataTypes
         mbSkipCheckChange = False
     End Sub
 
-    Private Sub FilterDataTypes_Frm2_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub uoPickDataTypes_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Timer1.Enabled = True 'let screen load first on screen before populating grid
 
         'Populate CrumbLabel

@@ -75,7 +75,7 @@ Public Class uoPickStationDataTypes
 
     End Sub
 
-    Private Sub SelectDataTypeForm_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub uoPickStationDataTypes_Load(sender As Object, e As EventArgs) Handles Me.Load
         Timer1.Enabled = True
     End Sub
 
