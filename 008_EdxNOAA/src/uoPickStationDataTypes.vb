@@ -414,10 +414,10 @@ Public Class uoPickStationDataTypes
         End If
 
 
-        Dim wfDB As frmSelectFilter
+        Dim frmFilter As frmSelectFilter
         ' mfrmParent must be a frmSelectFilter here, because seriesSelected is the collection this
         ' step writes its result into.
-        wfDB = mfrmParent
+        frmFilter = mfrmParent
         If (okToContinue = MsgBoxResult.Ok) Then
             For Each row As DataRow In stationsDataTable.Rows
                 If row(0) Then
@@ -444,7 +444,7 @@ Public Class uoPickStationDataTypes
 
                     ' A series id already in seriesSelected is left as it was, so picking the same
                     ' series twice does not replace its attributes.
-                    If Not wfDB.seriesSelected.ContainsKey(seriesid) Then
+                    If Not frmFilter.seriesSelected.ContainsKey(seriesid) Then
                         Dim sa As New SeriesAttributes With {
                         .Dataset = String.Format("{0} ({1})", datasetName, datasetId),
                         .Station = String.Format("{0} ({1})", CStr(row(1)), CStr(row(2))), ' stationid (stationname)
@@ -455,7 +455,7 @@ Public Class uoPickStationDataTypes
                         .datasetId = datasetId,
                         .seriesId = seriesid
                                 }
-                        wfDB.seriesSelected.Add(seriesid, sa)
+                        frmFilter.seriesSelected.Add(seriesid, sa)
                     End If
 
                 End If
@@ -519,10 +519,10 @@ Public Class uoPickStationDataTypes
             If row.Index <> viRowToSkip Then
                 row.Cells(0).Value = vbChecked
                 Dim stationid As String = StationsDataGridView.Rows(row.Index).Cells(1).Value
-                Dim locationid As String = StationsDataGridView.Rows(row.Index).Cells(4).Value
+                Dim datatypeid As String = StationsDataGridView.Rows(row.Index).Cells(4).Value
                 ' The lookup key is the StationId and DataTypeId columns (cells 1 and 4), which
                 ' matches the table's primary key. Rows missing from the table are skipped.
-                Dim dr As DataRow = stationsDataTable.Rows.Find(New Object() {stationid, locationid})
+                Dim dr As DataRow = stationsDataTable.Rows.Find(New Object() {stationid, datatypeid})
                 If dr IsNot Nothing Then
                     dr.Item("MyCheck") = vbChecked
                 End If
@@ -651,12 +651,12 @@ Public Class uoPickStationDataTypes
                 StationsDataGridView.DataSource = dv
 
                 Dim tmpStr As String = ""
-                For Each but As DataGridViewColumn In (StationsDataGridView.Columns)
-                    tmpStr = tmpStr & but.Name & vbCrLf
+                For Each col As DataGridViewColumn In (StationsDataGridView.Columns)
+                    tmpStr = tmpStr & col.Name & vbCrLf
 
-                    If but.Name = "MyCheck" Then
-                        but.HeaderText = "  "
-                        but.Frozen = True
+                    If col.Name = "MyCheck" Then
+                        col.HeaderText = "  "
+                        col.Frozen = True
                     End If
                 Next
             End If
@@ -744,15 +744,15 @@ Public Class uoPickStationDataTypes
         dtn = stationsDataTable.Clone()
         Dim maxoffset As Integer = 0
 
-        Dim thefetchedRows As Integer = stationsDataTable.Rows.Count \ Limit
+        Dim pageCount As Integer = stationsDataTable.Rows.Count \ Limit
         If stationsDataTable.Rows.Count Mod Limit > 0 Then
-            thefetchedRows = thefetchedRows + 1
+            pageCount = pageCount + 1
         End If
 
         ' While later pages exist, the page ends at pageNumber * Limit - 1; otherwise it ends at
         ' the last row. With 2500 rows, page 2 copies indices 1000 to 1999 and page 3 copies 2000
         ' to 2499.
-        If thefetchedRows > pageNumber Then
+        If pageCount > pageNumber Then
             maxoffset = pageNumber * Limit - 1
         Else
             maxoffset = stationsDataTable.Rows.Count - 1
@@ -771,11 +771,11 @@ Public Class uoPickStationDataTypes
                 StationsDataGridView.DataSource = dv
                 Dim tmpStr As String = ""
 
-                For Each but As DataGridViewColumn In (StationsDataGridView.Columns)
-                    tmpStr = tmpStr & but.Name & vbCrLf
-                    If but.Name = "MyCheck" Then
-                        but.HeaderText = "  "
-                        but.Frozen = True
+                For Each col As DataGridViewColumn In (StationsDataGridView.Columns)
+                    tmpStr = tmpStr & col.Name & vbCrLf
+                    If col.Name = "MyCheck" Then
+                        col.HeaderText = "  "
+                        col.Frozen = True
                     End If
                 Next
             End If
@@ -810,13 +810,13 @@ Public Class uoPickStationDataTypes
         If e.Button = MouseButtons.Left AndAlso e.ColumnIndex = 0 AndAlso e.RowIndex > -1 Then
             ' Need to update the stationsDataTable because it is updated when grid is sorted, 
             ' but grid is not updated when stationsDataTable is sorted (??)
-            Dim dta As Boolean = StationsDataGridView.Rows(e.RowIndex).Cells(0).Value
+            Dim isChecked As Boolean = StationsDataGridView.Rows(e.RowIndex).Cells(0).Value
             Dim station As String = StationsDataGridView.Rows(e.RowIndex).Cells(1).Value
 
             Dim dtype As String = StationsDataGridView.Rows(e.RowIndex).Cells(4).Value
             Dim row As DataRow = stationsDataTable.Rows.Find(New Object() {station, dtype})
             If Not row Is Nothing Then
-                row.Item("MyCheck") = dta
+                row.Item("MyCheck") = isChecked
             End If
 
 
