@@ -238,19 +238,19 @@ Public Class uoPickLocations
     End Sub
 
     Private Sub RestoreSelectAllCB()
-        Dim select1 As Boolean = False
+        Dim allChecked As Boolean = False
 
         ' An empty list never counts as all selected.
         If LocationsListBox.Items.Count = LocationsListBox.CheckedItems.Count Then
             If LocationsListBox.Items.Count > 0 Then
-                select1 = True
+                allChecked = True
             End If
         End If
 
         ' The flag stops chckSelectAll_CheckedChanged from checking or unchecking every item when
         ' only the box's state is being synced.
         mbSkipCheckChange = True
-        chckSelectAll.Checked = select1
+        chckSelectAll.Checked = allChecked
         mbSkipCheckChange = False
 
     End Sub
@@ -493,7 +493,7 @@ Public Class uoPickLocations
     End Sub
 
     Private Sub TotalPagesTB_KeyPress(sender As Object, e As KeyPressEventArgs) Handles TotalPagesTB.KeyPress
-        Dim size As Integer
+        Dim slashIndex As Integer
         Dim pageAsInt As Integer
         Dim pageS As String
         TotalPagesTB.Focus()
@@ -501,9 +501,9 @@ Public Class uoPickLocations
             e.Handled = True
             ' Reads the page number before the slash: "3/7" gives 3. Text with no slash is read
             ' whole.
-            size = TotalPagesTB.Text.IndexOf("/")
-            If (size > 0) Then
-                pageS = TotalPagesTB.Text.Substring(0, size)
+            slashIndex = TotalPagesTB.Text.IndexOf("/")
+            If (slashIndex > 0) Then
+                pageS = TotalPagesTB.Text.Substring(0, slashIndex)
                 pageNumber = myCInt(pageS)
             Else
                 pageNumber = myCInt(TotalPagesTB.Text)
