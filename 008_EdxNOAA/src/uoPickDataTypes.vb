@@ -130,7 +130,7 @@ Public Class uoPickDataTypes
 
     Private Function LoadCommonDataTypes() As Boolean
         mColl.Clear()
-        Dim srvr As String = mPrefs.ServerURL
+        Dim url As String = mPrefs.ServerURL
         Dim jsonString As String = ""
         Dim errMsg As String = ""
         Dim errorNum As String = ""
@@ -144,13 +144,13 @@ Public Class uoPickDataTypes
         ' Joining with & appends one parameter per location.
         Dim locationIds = String.Join("&", mlocationsList.ToArray())
         ' At most Limit (1000) data types are requested, in one call.
-        srvr = srvr & "/datatypes?limit=" & Limit.ToString & "&sortfield=name&sortorder=asc&" & locationIds
+        url = url & "/datatypes?limit=" & Limit.ToString & "&sortfield=name&sortorder=asc&" & locationIds
 
         If datasetId <> "" Then
-            srvr = srvr & "&datasetid=" & datasetId
+            url = url & "&datasetid=" & datasetId
         End If
 
-        jsonString = parser.DownloadData(Nothing, srvr, errMsg, "DataTypes", errorNum, True)
+        jsonString = parser.DownloadData(Nothing, url, errMsg, "DataTypes", errorNum, True)
         ' A cancel is detected only by this exact return text, not through errMsg.
         If jsonString.Equals("User cancelled") Then
             Return False
@@ -248,13 +248,13 @@ Public Class uoPickDataTypes
         dataTable.Columns.Add("AvailableFor")
         Dim result As DialogResult
         Dim job As BaseJob
-        Dim frm1 As FrmJobProgress
+        Dim frmJob As FrmJobProgress
 
         job = CType(rJob, BaseJob)
-        frm1 = New FrmJobProgress(job)
+        frmJob = New FrmJobProgress(job)
         rJob = job
-        frm1.StartPosition = FormStartPosition.CenterParent
-        result = frm1.ShowDialog(Me)
+        frmJob.StartPosition = FormStartPosition.CenterParent
+        result = frmJob.ShowDialog(Me)
 
         Desc2Label.Text = "Showing all available data types for the specified " & LCase(clsUtil.MakePluralLocationCategoryName(locationCategoryName)) & "."
         Me.Text = "Filter Data Types (Total Count= " & CStr(mColl.Count) & " )"
@@ -367,9 +367,9 @@ Public Class uoPickDataTypes
                 End If
             Else
                 If TypeOf (ctrl) Is uoPickLocations Then
-                    Dim ctrl2 As uoPickLocations = CType(ctrl, uoPickLocations)
+                    Dim pickLocations As uoPickLocations = CType(ctrl, uoPickLocations)
 
-                    If ctrl2.locationCategoryId.Equals(locationCategoryId) Then
+                    If pickLocations.locationCategoryId.Equals(locationCategoryId) Then
                         ctrl.Show()
                         Return
                     End If
