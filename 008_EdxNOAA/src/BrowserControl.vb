@@ -60,7 +60,7 @@ Public Class BrowserControl
 
         'Prepare the attributes of the selected series for the database
 
-        Dim stationsAttrs = New Hashtable
+        Dim selectedSeriesAttrs = New Hashtable
         Dim datasetAttr As Object
         For Each itm In selectedItems
 
@@ -88,11 +88,11 @@ Public Class BrowserControl
 
             seriesAttr.Add("last_update", lastUpdate)
             seriesAttr.Add("freq", freqName)
-            stationsAttrs.Add(seriesName, seriesAttr)
+            selectedSeriesAttrs.Add(seriesName, seriesAttr)
 
 
         Next
-        mDb.PrepareBrowseSelection(stationsAttrs)
+        mDb.PrepareBrowseSelection(selectedSeriesAttrs)
 
     End Sub
 

@@ -68,12 +68,12 @@ Public Class jobDownloadStationData
         mPrefs = rPrefs
         dataTypeIdslist = vDataTypesList
         datasetId = vDatasetId
-        Dim datatTypeIdsList As List(Of String) = New List(Of String)
+        Dim dataTypeParams As List(Of String) = New List(Of String)
         ' Example: keys "A" and "B" give "datatypeid=A&datatypeid=B".
         For Each pair In dataTypeIdslist
-            datatTypeIdsList.Add("datatypeid=" & pair.Key)
+            dataTypeParams.Add("datatypeid=" & pair.Key)
         Next
-        mdatatypeIds = String.Join("&", datatTypeIdsList.ToArray())
+        mdatatypeIds = String.Join("&", dataTypeParams.ToArray())
         murlList = vurlList
         mRegistrationKey = vRegistrationKey
         mAllDataTypesForStationsHT = allDataTypesForStationsHT
