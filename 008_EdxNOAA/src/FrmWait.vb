@@ -55,13 +55,13 @@ Public Class frmWait
         End If
         mbDownloadTaskStarted = False
         ' The download runs on a background thread so the dialog keeps painting while it waits.
-        mThrd = New Thread(AddressOf DownloadTask1)
+        mThrd = New Thread(AddressOf DownloadTask)
         mThrd.IsBackground = True
         mThrd.Start(downloadData)
         TimerProgress.Interval = 400
         TimerProgress.Enabled = True
     End Sub
-    Public Sub DownloadTask1(data As Object)
+    Public Sub DownloadTask(data As Object)
         Dim results As String
 
         ' The timer ignores ticks until this flag is set, so thread state is not judged before the

@@ -238,7 +238,7 @@ Public Class jobDownloadStationData
     ''' Sequential variant that pairs stations while paging. Here, non-station categories also
     ''' require the data type to be named in the URL.
     ''' </summary>
-    Public Sub DownloadTask2(data As Object)
+    Public Sub DownloadTaskSequential(data As Object)
 
         SyncLock (mObj)
             mbDownloadTaskStarted = True
@@ -404,7 +404,7 @@ Public Class jobDownloadStationData
     ''' <summary>
     ''' Like GetDataTypeIdFromUrl, but returns only the first value, or "".
     ''' </summary>
-    Public Function GetDataTypeIdFromUrl2(vUrl As String) As String
+    Public Function GetFirstDataTypeIdFromUrl(vUrl As String) As String
         If vUrl.Contains("?") Then vUrl = vUrl.Substring(vUrl.IndexOf("?") + 1)
         Dim paramsPair As String() = vUrl.Split("&")
 

@@ -122,7 +122,7 @@ Public Class RuleTests
             Dim pairs As New Collection
             Dim job As New jobDownloadStationData(pairs, 1, "t", "ST", New clsJsonResponseReader(Prefs()), Prefs(), "GHCND",
                                                   New List(Of KeyValuePair(Of String, String)), urls, Token, types)
-            Dim run = Tasks.Task.Run(Sub() If sequential Then job.DownloadTask2(Nothing) Else job.DownloadTask(Nothing))
+            Dim run = Tasks.Task.Run(Sub() If sequential Then job.DownloadTaskSequential(Nothing) Else job.DownloadTask(Nothing))
             Assert.True(run.Wait(TimeSpan.FromSeconds(30)))
             Assert.True(pairs.Contains("S:1_PRCP"))
             Assert.NotEqual("", job.GetErrorMsg())
