@@ -74,7 +74,7 @@ Public Class BrowserControl
             Dim startDate As String = datasetAttr("startdate")
 
             Dim seriesAttr = New Hashtable
-            Dim seriesName = CStr(itm.Key)
+            Dim seriesName = itm.Key
             Dim seriesComponents = seriesName.Split("."c)
             seriesAttr.Add("description", seriesComponents(0))
             seriesAttr.Add("start", startDate)

@@ -62,8 +62,6 @@ Public Class frmWait
         TimerProgress.Enabled = True
     End Sub
     Public Sub DownloadTask(data As Object)
-        Dim results As String
-
         ' The timer ignores ticks until this flag is set, so thread state is not judged before the
         ' task begins.
         SyncLock mObj
@@ -73,8 +71,7 @@ Public Class frmWait
         Dim url As String = downloadData.surl
         ' TLS 1.2 is set for the whole process before the request is made.
         Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
-        results = NOAADownloader.DownloadData(url, downloadData.vRegKey, cancellationToken, msErrorMsg)
-        msContents = results
+        msContents = NOAADownloader.DownloadData(url, downloadData.vRegKey, cancellationToken, msErrorMsg)
         msContentType = clsDownloadCache.GetContentType(url)
     End Sub
 

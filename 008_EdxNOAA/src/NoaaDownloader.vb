@@ -106,10 +106,9 @@ Public Class NOAADownloader
                 Dim reader As StreamReader = New StreamReader(inStream)
                 msContents = reader.ReadToEnd()
                 reader.Close()
-                Dim msContentType As String = CType(response, Net.HttpWebResponse).ContentType
                 ' Only successful bodies are cached, so failed URLs are requested again next
                 ' time.
-                clsDownloadCache.AddFile(url, msContents, msContentType)
+                clsDownloadCache.AddFile(url, msContents, CType(response, Net.HttpWebResponse).ContentType)
 
                 Return msContents
             Catch ex As WebException

@@ -83,8 +83,7 @@ Public Class jobDownloadStationDataTypes
         Next
         ' One step per location, matching the single UpdateProgress call in each download.
         RaiseResetProgress(mLocationIds.Count)
-        Dim msg As String = "Getting Data Types..."
-        RaiseChangeProgressText(msg)
+        RaiseChangeProgressText("Getting Data Types...")
 
         dataTypesResponsesHT = New Hashtable
 

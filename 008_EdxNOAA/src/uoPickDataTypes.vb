@@ -232,8 +232,7 @@ Public Class uoPickDataTypes
         ' The job writes its results into mColl, which PerformAction reads after the progress
         ' dialog closes. mColl is shared with the shared tab, and LoadCommonDataTypes clears it.
         Dim job As IJob = New jobDownloadStationDataTypes(mColl, mlocationsList.Count, "Getting data type results", locationCategoryId, parser, mPrefs, datasetId, mlocationsList, parser.GetRegistrationKey())
-        Dim tmpallDataTypesLoaded As Boolean = PerformAction(job)
-        allDataTypesLoaded = tmpallDataTypesLoaded
+        allDataTypesLoaded = PerformAction(job)
 
     End Sub
     ''' <summary>

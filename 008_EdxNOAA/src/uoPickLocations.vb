@@ -87,9 +87,7 @@ Public Class uoPickLocations
                 Dim hashEnumerator As IDictionaryEnumerator = locationCategoriesHT.GetEnumerator()
                 While hashEnumerator.MoveNext()
                     Dim entry As DictionaryEntry = hashEnumerator.Current
-                    Dim value As String = entry.Value
-                    Dim key As String = entry.Key
-                    LocationCategoriesCB.Items.Add(key)
+                    LocationCategoriesCB.Items.Add(entry.Key)
                 End While
                 ' The combo box is sorted, so index 0 is the alphabetically first category. Moving
                 ' from no selection to index 0 raises SelectedIndexChanged, which loads that
@@ -576,8 +574,7 @@ Public Class uoPickLocations
         End If
 
         For Each location As String In selectedLocationsList
-            Dim locationString As String = location.ToString
-            Dim value As String = allLocationsHT(locationString)
+            Dim value As String = allLocationsHT(location)
 
             ' Stations are sent as stationid; every other category is sent as locationid.
             If locationCategoryId.Equals("stations") Then
@@ -585,7 +582,7 @@ Public Class uoPickLocations
             Else
                 xParams.Add("locationid=" & value)
             End If
-            xLocationNames.Add(locationString)
+            xLocationNames.Add(location)
         Next
 
         ' remove old Picks
@@ -618,10 +615,9 @@ Public Class uoPickLocations
         ' Each name is already in selectedLocationsList, so the ItemCheck raised by SetItemChecked
         ' leaves the list unchanged. A change there would break this For Each.
         For Each location As String In selectedLocationsList
-            Dim index As Integer, locationString As String = location.ToString()
-            Dim value As String = allLocationsHT(locationString)
+            Dim index As Integer
 
-            index = LocationsListBox.Items.Add(locationString)
+            index = LocationsListBox.Items.Add(location)
             LocationsListBox.SetItemChecked(index, True)
         Next
 
