@@ -457,7 +457,6 @@ Public Class uoPickDataTypes
     End Function
 
     Private Sub FilterAllByText()
-        Dim rows As DataGridViewRowCollection = DataGridViewAll.Rows
         ' A new view over the whole table is built on each call, so filters do not stack, and
         ' empty text shows every row again.
         Dim dtview As DataView = New DataView(mds2.Tables(0))
@@ -479,7 +478,6 @@ Public Class uoPickDataTypes
     End Sub
 
     Private Sub FilterCommonByText()
-        Dim rows As DataGridViewRowCollection = DataGridViewCommon.Rows
         Dim dtview As DataView = New DataView(mds1.Tables(0))
 
         If FindSharedTextBox.TextLength > 0 Then

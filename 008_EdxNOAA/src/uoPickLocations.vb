@@ -492,7 +492,6 @@ Public Class uoPickLocations
 
     Private Sub TotalPagesTB_KeyPress(sender As Object, e As KeyPressEventArgs) Handles TotalPagesTB.KeyPress
         Dim slashIndex As Integer
-        Dim pageAsInt As Integer
         Dim pageS As String
         TotalPagesTB.Focus()
         If e.KeyChar = ChrW(Keys.Enter) Then

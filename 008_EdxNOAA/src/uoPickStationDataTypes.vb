@@ -186,7 +186,6 @@ Public Class uoPickStationDataTypes
                     ' types requests.
                     If mbSelectedAll Then
                         Dim mdatatypeids2 As New List(Of KeyValuePair(Of String, String))
-                        Dim dc As New List(Of KeyValuePair(Of String, String))
                         Dim myEnumerator As IDictionaryEnumerator = mAllDataTypesForStationsHT.GetEnumerator()
                         While myEnumerator.MoveNext()
                             Dim item = myEnumerator.Current
@@ -302,7 +301,6 @@ Public Class uoPickStationDataTypes
 
     Private Sub FilterByText()
         If mds.Tables.Count = 0 Then Exit Sub
-        Dim rows As DataGridViewRowCollection = StationsDataGridView.Rows
         Dim theView As DataView
         theView = New DataView(mds.Tables(0))
         If FindTextBox.TextLength > 0 Then
