@@ -124,7 +124,7 @@ Public Class uoPickStationDataTypes
         End If
 
 
-        CrumbLabel.Text = "Select Stations:" & Chr(13) + Chr(10) & Chr(13) + Chr(10) & "Dataset: " & datasetName & " (" & datasetId & ")" & vbNewLine & tmpLocationsStr & vbNewLine & "Data Types: " & tmpDataTypesStr
+        CrumbLabel.Text = "Select Stations:" & vbNewLine & vbNewLine & "Dataset: " & datasetName & " (" & datasetId & ")" & vbNewLine & tmpLocationsStr & vbNewLine & "Data Types: " & tmpDataTypesStr
 
         LoadStationsList()
 
