@@ -571,7 +571,7 @@ endOfCategories:
     '=================================================================
     Public Function ReadSeries(ByRef id As String, Optional ByVal skipSeriesData As Boolean = False, Optional ByRef seriesInfo As EiaSeriesInfo = Nothing) As Boolean
         Dim i As Integer, Success As Boolean, obsRead As Boolean = False
-        Dim iname, ifreq, iStart, iEnd, sTmp As String
+        Dim iname, ifreq, iStart, iEnd, hourlyFreq As String
         Dim ilastupdate As Date
         '
         'Read the series object from the web reply
@@ -604,7 +604,7 @@ endOfCategories:
         ifreq = Nothing
         iStart = Nothing
         iEnd = Nothing
-        sTmp = Nothing
+        hourlyFreq = Nothing
         ilastupdate = Nothing
         Do
             '
@@ -650,16 +650,16 @@ endOfCategories:
                     Exit Function
                 End If
                 ifreq = CStr(val)
-                ' "HL" and "H" both become "H", and sTmp records which one arrived, because only
-                ' HL periods have an hour offset applied below. sTmp is set whenever ifreq ends up
-                ' as "H", so the sTmp.Equals calls further down never see Nothing.
+                ' "HL" and "H" both become "H", and hourlyFreq records which one arrived, because only
+                ' HL periods have an hour offset applied below. hourlyFreq is set whenever ifreq ends up
+                ' as "H", so the hourlyFreq.Equals calls further down never see Nothing.
                 If ifreq = "4" Then
                     ifreq = "W"
                 ElseIf ifreq = "HL" Then
-                    sTmp = "HL"
+                    hourlyFreq = "HL"
                     ifreq = "H"
                 ElseIf ifreq = "H" Then
-                    sTmp = "H"
+                    hourlyFreq = "H"
                     ifreq = "H"
                 End If
                 'should be eviews include- not sure about annual- will try
@@ -778,7 +778,7 @@ endOfCategories:
                 ' -> "2017-03-15 05:00". For HL the text from character 12 is read as a signed
                 ' hour count and its negation is added: "20170315T05-07" -> "2017-03-15 12:00".
                 iStart = Left(iStart, 4) & "-" & Mid(iStart, 5, 2) & "-" & Mid(iStart, 7, 2) & " " & Mid(iStart, 10, 2) & ":00"
-                If sTmp.Equals("HL") Then
+                If hourlyFreq.Equals("HL") Then
                     Dim tmpdate As System.DateTime = System.DateTime.Parse(iStart)
                     Dim lhour As Double = System.Convert.ToDouble(Mid(origstart, 12)) * -1
                     Dim addDate As System.DateTime = tmpdate.AddHours(lhour)
@@ -809,7 +809,7 @@ endOfCategories:
             ElseIf ifreq = "H" Then
                 Dim origend As String = iEnd
                 iEnd = Left(iEnd, 4) & "-" & Mid(iEnd, 5, 2) & "-" & Mid(iEnd, 7, 2) & " " & Mid(iEnd, 10, 2) & ":00"
-                If sTmp.Equals("HL") Then
+                If hourlyFreq.Equals("HL") Then
                     Dim tmpdate As System.DateTime = System.DateTime.Parse(iEnd)
                     Dim lhour As Double = System.Convert.ToDouble(Mid(origend, 12)) * -1
                     Dim addDate As System.DateTime = tmpdate.AddHours(lhour)
@@ -836,12 +836,11 @@ endOfCategories:
             For k As Integer = 0 To (seriesObsBufferCount - 1)
                 Dim tmp As String = seriesObsBufferIds(k)
                 Dim tmpId As String = Left(tmp, 4) & "-" & Mid(tmp, 5, 2) & "-" & Mid(tmp, 7, 2) & " " & Mid(tmp, 10, 2) & ":00"
-                If sTmp.Equals("HL") Then
+                If hourlyFreq.Equals("HL") Then
                     Dim tmpdate As System.DateTime = System.DateTime.Parse(tmpId)
                     Dim lhour As Double = System.Convert.ToDouble(Mid(tmp, 12)) * -1
                     Dim addDate As System.DateTime = tmpdate.AddHours(lhour)
-                    Dim fid As String = addDate.ToString("yyyy-MM-dd HH:mm")
-                    seriesObsBufferIds(k) = fid
+                    seriesObsBufferIds(k) = addDate.ToString("yyyy-MM-dd HH:mm")
                 Else
 
                     seriesObsBufferIds(k) = tmpId
