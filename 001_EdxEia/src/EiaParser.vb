@@ -1829,26 +1829,26 @@ endOfCategories:
 
     Public Function ParseRoutesResponse(content() As Byte) As Hashtable
         Dim RetHashTable As New Hashtable
-        ' lastName marks how far parsing got and is quoted in the catch-all message, so a failure
+        ' lastStep marks how far parsing got and is quoted in the catch-all message, so a failure
         ' report names the step that threw.
-        Dim lastName As String = "init"
+        Dim lastStep As String = "init"
         If content Is Nothing Then
             HandleError("Route selection was passed in an empty value.")
             ParseRoutesResponse = RetHashTable
             Exit Function
         End If
         Try
-            lastName = "a"
+            lastStep = "a"
             Dim msg As String = Encoding.UTF8.GetString(content)
-            lastName = "b"
+            lastStep = "b"
             Dim result As JObject = JObject.Parse(msg)
-            lastName = "c"
+            lastStep = "c"
             If (HasAPIError(result)) Then
                 HandleError(FormatAPIError("Route selection returned an unexpected error"))
                 ParseRoutesResponse = RetHashTable
                 Exit Function
             End If
-            lastName = "c2"
+            lastStep = "c2"
             'Check if this is a root node (i.e. categoryId=0).
             'Code below currently assumes you have passed in a specific route path.
             'If this is the root node, then do not throw the 'no routes found',
@@ -1856,7 +1856,7 @@ endOfCategories:
             'Most likely it had frequucy, or datatype, or data send back, by mistake.
             Dim lHasResponseElems As Boolean = (HasKeyPath(result, "response\frequency", "\") OrElse HasKeyPath(result, "response\facets", "\") OrElse HasKeyPath(result, "response\data", "\"))
             '
-            lastName = "d"
+            lastStep = "d"
             If Not HasKeyPath(result, "response\routes", "\") Then
                 If Not (lHasResponseElems) Then
                     HandleError("Routes array could not be found in response.")
@@ -1864,7 +1864,7 @@ endOfCategories:
                 ParseRoutesResponse = RetHashTable
                 Exit Function
             End If
-            lastName = "e"
+            lastStep = "e"
             Dim routetmp As JToken = result("response")("routes")
             If (routetmp Is Nothing) Then
                 If Not (lHasResponseElems) Then
@@ -1873,34 +1873,34 @@ endOfCategories:
                 ParseRoutesResponse = RetHashTable
                 Exit Function
             End If
-            lastName = "f"
+            lastStep = "f"
             If ((routetmp.Type <> JTokenType.Array)) Then
                 HandleError("Routes group was not the expected type.")
                 ParseRoutesResponse = RetHashTable
                 Exit Function
             End If
-            lastName = "g0"
+            lastStep = "g0"
             For Each row In routetmp
-                lastName = "g1"
+                lastStep = "g1"
                 If (row.Type <> JTokenType.Object) Then
                     HandleError("Routes element was not the expected type.")
                     ParseRoutesResponse = RetHashTable
                     Exit Function
                 End If
-                lastName = "g2"
+                lastStep = "g2"
                 Dim robj As JObject = CType(row, JObject)
                 If (Not (robj.ContainsKey("id"))) Then
                     HandleError("Route element id is missing.")
                     ParseRoutesResponse = RetHashTable
                     Exit Function
                 End If
-                lastName = "g3"
+                lastStep = "g3"
                 Dim rid As String = robj("id").ToString
-                lastName = "g4"
+                lastStep = "g4"
                 ' When a route id repeats, the first occurrence is kept. A missing or empty name
                 ' falls back to the id, and a missing or empty description falls back to the name.
                 If (Not (RetHashTable.ContainsKey(rid))) Then
-                    lastName = "g5"
+                    lastStep = "g5"
                     Dim rname As String = ""
                     If (robj.ContainsKey("name")) Then
                         rname = robj("name").ToString()
@@ -1908,7 +1908,7 @@ endOfCategories:
                     If (rname.Length = 0) Then
                         rname = rid
                     End If
-                    lastName = "g6"
+                    lastStep = "g6"
                     Dim rdesc As String = ""
                     If (robj.ContainsKey("description")) Then
                         rdesc = robj("description").ToString()
@@ -1916,18 +1916,18 @@ endOfCategories:
                     If (rdesc.Length = 0) Then
                         rdesc = rname
                     End If
-                    lastName = "g7"
+                    lastStep = "g7"
                     Dim newrouteinfo As EiaRouteInfo = New EiaRouteInfo()
                     newrouteinfo.id = rid
                     newrouteinfo.name = rname
                     newrouteinfo.description = rdesc
-                    lastName = "g8"
+                    lastStep = "g8"
                     RetHashTable.Add(rid, newrouteinfo)
                 End If
             Next
-            lastName = "end"
+            lastStep = "end"
         Catch ex As Exception
-            HandleError("Route parser (" & lastName & ") encountered unexpected error: " & ex.Message)
+            HandleError("Route parser (" & lastStep & ") encountered unexpected error: " & ex.Message)
         End Try
         Return RetHashTable
     End Function
