@@ -1007,7 +1007,7 @@ endOfCategories:
             If val = "category_id" Then
                 found = True
                 ReadToken()
-                If CBool(t <> JsonTokenType.JSON_STRING) And CBool(t <> JsonTokenType.JSON_NUMBER) Then
+                If (t <> JsonTokenType.JSON_STRING) And (t <> JsonTokenType.JSON_NUMBER) Then
                     ReadCategory = False
                     Exit Function
                 End If
@@ -1194,7 +1194,7 @@ endOfCategories:
             '
             If (val = "category_id") Then
                 ReadToken()
-                If CBool(t <> JsonTokenType.JSON_STRING) And CBool(t <> JsonTokenType.JSON_NUMBER) Then
+                If (t <> JsonTokenType.JSON_STRING) And (t <> JsonTokenType.JSON_NUMBER) Then
                     ReadChildCategory = False
                     Exit Function
                 End If
@@ -1542,7 +1542,7 @@ endOfCategories:
             ' categoryId is a String, so it holds "-1" here. The comparison with searchCategoryId
             ' below converts it to a number, so a non-numeric category_id throws
             ' InvalidCastException.
-            categoryId = CInt(-1)
+            categoryId = -1
             datasetUrl = Nothing
             Do
                 ReadToken()
@@ -1668,7 +1668,7 @@ endOfCategories:
 
 
         Catch ex As Exception
-            Dim msg = ex.Message.ToString
+            Dim msg = ex.Message
         End Try
 
         Return RetHashTable
@@ -1716,7 +1716,7 @@ endOfCategories:
         If dataarray IsNot Nothing AndAlso dataarray.Count > 0 Then
             If dataarray.Type = JTokenType.Object Then
                 For Each prop As JProperty In dataarray
-                    Dim pname As String = prop.Name.ToString
+                    Dim pname As String = prop.Name
                     Dim dataalias As String = ""
                     Dim dataunit As String = ""
                     ' For each data column, the alias is preferred over the units as the display
@@ -1986,7 +1986,7 @@ endOfCategories:
                 Dim results As JToken = result("response")
             End If
         Catch ex As Exception
-            Dim msg = ex.Message.ToString
+            Dim msg = ex.Message
             ParseDatasetsResponse = False
             Exit Function
         End Try
@@ -2026,7 +2026,7 @@ endOfCategories:
         If dataarray IsNot Nothing AndAlso dataarray.Count > 0 Then
             If dataarray.Type = JTokenType.Array Then
                 For Each prop As JProperty In dataarray(0)
-                    Dim pname As String = prop.Name.ToString
+                    Dim pname As String = prop.Name
                     ' A data column named "type" is stored as "eia-type". The route's own "type"
                     ' key is the one left out in the merge below, so the two never share a name.
                     If pname.Equals("type") Then
@@ -2172,7 +2172,7 @@ endOfCategories:
         If dataarray IsNot Nothing And dataarray.Count > 0 Then
             If dataarray.Type = JTokenType.Array Then
                 For Each prop As JProperty In dataarray(0)
-                    Dim pname As String = prop.Name.ToString
+                    Dim pname As String = prop.Name
                     Dim isDataType As Boolean = datatypeids.Contains(pname)
 
                     'if prop string does not already exist in key, add it
@@ -2193,8 +2193,7 @@ endOfCategories:
         tempDataTable.Columns.Add("Freq")
 
         For Each column In dataTableColumns
-            Dim tempCol As New DataColumn(column)
-            tempDataTable.Columns.Add(tempCol)
+            tempDataTable.Columns.Add(New DataColumn(column))
         Next
 
         If dataObj IsNot Nothing And dataObj.Count > 0 Then
@@ -2391,11 +2390,9 @@ endOfCategories:
                 End If
                 ' Closing the reply frees its connection; unclosed replies use up the connection limit.
                 istrm.Close()
-                Dim newcache As URLCacheElem = New URLCacheElem(content)
-                URLCache.Add(url, newcache)
+                URLCache.Add(url, New URLCacheElem(content))
                 FetchUrl = True
-            Catch ex1 As WebException
-                Dim ex As WebException = ex1
+            Catch ex As WebException
                 ' Only rate-limit replies are retried. retrycount goes to 2 and then 3, giving
                 ' waits of 5000 and 10000 ms, so there are at most three attempts and 15 seconds
                 ' of waiting. A fourth refusal, and any other WebException, shows a message box
