@@ -73,12 +73,10 @@ Public Class ServerDatabase
     Public Sub ReadObject(ByVal objectId As String, ByVal destFreqInfo As String,
                           ByRef attr As Object, ByRef vals As Object, ByRef ids As Object) _
         Implements EViewsEdx.IDatabase.ReadObject
-        Dim apikey As String = mAPIKey
-
         Dim url As String = ""
         Dim routeData As New Hashtable
         If mAPIVersion = ApiVersion.APIv1 Then
-            url = "https://" & serverUrl & "/series/?series_id=" & StrConv(objectId, VbStrConv.Uppercase) & "&api_key=" & apikey
+            url = "https://" & serverUrl & "/series/?series_id=" & StrConv(objectId, VbStrConv.Uppercase) & "&api_key=" & mAPIKey
         ElseIf mAPIVersion = ApiVersion.APIv2 Then
             ' GetUrlStringFromId also fills routeData, which ParseDataResponse needs to read the
             ' reply. Both URLs sort by period, newest first.
@@ -308,7 +306,6 @@ Public Class ServerDatabase
     ''' Keys become object ids and values must be EiaSeriesInfo, as SearchNext reads them.
     ''' </summary>
     Public Sub PrepareBrowserSelectionV2(selectedSeries As Hashtable)
-        Dim oSelectedSeries As IDictionaryEnumerator = selectedSeries.GetEnumerator
         searchEnumerator = selectedSeries.GetEnumerator
     End Sub
 
