@@ -312,8 +312,6 @@ Public Class ucSelectRoutes
         If routeResultsHT.Count > 0 Then
             AddRouteCB(2, routeResultsHT)
             For Each de As DictionaryEntry In routeResultsHT
-                Dim routeInfo As EiaRouteInfo
-                routeInfo = CType(de.Value, EiaRouteInfo)
                 ' Child routes are merged into mRoutesHT by key so NextBtn_Click can resolve every
                 ' level. The first entry stored for a key is kept.
                 If Not mRoutesHT.ContainsKey(de.Key) Then
@@ -322,7 +320,7 @@ Public Class ucSelectRoutes
             Next
         Else
             mRouteFilters = parser.ParseRouteInformationResponse(data)
-            FillRouteFiters(mRouteFilters)
+            FillRouteFilters(mRouteFilters)
         End If
 
     End Sub
@@ -339,7 +337,7 @@ Public Class ucSelectRoutes
 
         If parser.FetchUrl(sUrl, data, True) = True Then
             mRouteFilters = parser.ParseRouteInformationResponse(data)
-            FillRouteFiters(mRouteFilters)
+            FillRouteFilters(mRouteFilters)
         End If
 
         Me.Cursor = Cursors.Default
@@ -363,20 +361,18 @@ Public Class ucSelectRoutes
         If routeResultsHT.Count > 0 Then
             AddRouteCB(3, routeResultsHT)
             For Each de As DictionaryEntry In routeResultsHT
-                Dim routeInfo As EiaRouteInfo
-                routeInfo = CType(de.Value, EiaRouteInfo)
                 If Not mRoutesHT.ContainsKey(de.Key) Then
                     mRoutesHT.Add(de.Key, de.Value)
                 End If
             Next
         Else
             mRouteFilters = parser.ParseRouteInformationResponse(data)
-            FillRouteFiters(mRouteFilters)
+            FillRouteFilters(mRouteFilters)
         End If
 
     End Sub
 
-    Private Sub FillRouteFiters(ByVal routeFilters As EiaRouteFilters)
+    Private Sub FillRouteFilters(ByVal routeFilters As EiaRouteFilters)
 
 
         FreqCB.ResetText()
@@ -490,16 +486,16 @@ Public Class ucSelectRoutes
                 selectedRouteId = selectedRouteId & "/" & mLastSelectedRoute3
             End If
 
-            Dim sffbf As List(Of String)
+            Dim savedFacetValues As List(Of String)
             ' Saved values for a facet are passed to the dialog only when the route matches the
             ' one used for the previous dialog. Otherwise the dialog starts with no selection.
             If Not mPreviousSelectedRoute.Equals(selectedRouteId) Then
-                sffbf = Nothing
+                savedFacetValues = Nothing
             Else
-                sffbf = CType(mFilterValuesByFacetIdHT(fo.id), List(Of String))
+                savedFacetValues = CType(mFilterValuesByFacetIdHT(fo.id), List(Of String))
             End If
 
-            Dim ff As New SelectFiltersByFacet(mfrmParent, mPrefs, selectedRouteId, fo, sffbf)
+            Dim ff As New SelectFiltersByFacet(mfrmParent, mPrefs, selectedRouteId, fo, savedFacetValues)
 
             Dim dr As DialogResult = ff.ShowDialog
             Dim chkItemsList As List(Of String) = Nothing
@@ -509,7 +505,7 @@ Public Class ucSelectRoutes
                 ' OK with nothing selected drops any saved values, unchecks the box and restores
                 ' its original text.
                 If chkItemsList.Count = 0 Then
-                    If Not sffbf Is Nothing Then
+                    If Not savedFacetValues Is Nothing Then
                         mFilterValuesByFacetIdHT.Remove(fcpId)
                     End If
                     ' Unchecking raises CheckedChanged again, but with Checked False it does
@@ -517,7 +513,7 @@ Public Class ucSelectRoutes
                     fcp.CheckState = CheckState.Unchecked
                     fcp.Text = CType(mCurrentRouteFacets.Item(fcp.Name), String)
                 Else
-                    If Not sffbf Is Nothing Then
+                    If Not savedFacetValues Is Nothing Then
                         mFilterValuesByFacetIdHT(fo.id) = chkItemsList
                     Else
                         If Not chkItemsList Is Nothing Then
@@ -614,29 +610,27 @@ Public Class ucSelectRoutes
             selectedCategory = CType(mRoutesHT(selectedCategory), EiaRouteInfo).id
         End If
         If mLastSelectedRoute2.Length > 0 Then
-            Dim selectedRoute2 As String = mLastSelectedRoute2
-            Dim selectedRouteInfo2 As EiaRouteInfo = CType(mRoutesHT(selectedRoute2), EiaRouteInfo)
+            Dim selectedRouteInfo2 As EiaRouteInfo = CType(mRoutesHT(mLastSelectedRoute2), EiaRouteInfo)
             selectedCategory = selectedCategory & " -> " & selectedRouteInfo2.id
         End If
         If mLastSelectedRoute3.Length > 0 Then
-            Dim selectedRoute3 As String = mLastSelectedRoute3
-            Dim selectedRouteInfo3 As EiaRouteInfo = CType(mRoutesHT(selectedRoute3), EiaRouteInfo)
+            Dim selectedRouteInfo3 As EiaRouteInfo = CType(mRoutesHT(mLastSelectedRoute3), EiaRouteInfo)
             selectedCategory = selectedCategory & " -> " & selectedRouteInfo3.id
 
         End If
-        Dim usss As ucSelectSeries
+        Dim earlierSeriesPanel As ucSelectSeries
         ' Any earlier series panel is disposed before a new one is added to Panel2.
-        usss = TryCast(FindControlRecursive(mfrmParent, "ucSelectSeries"), ucSelectSeries)
-        If Not usss Is Nothing Then
-            usss.Dispose()
+        earlierSeriesPanel = TryCast(FindControlRecursive(mfrmParent, "ucSelectSeries"), ucSelectSeries)
+        If Not earlierSeriesPanel Is Nothing Then
+            earlierSeriesPanel.Dispose()
         End If
         Me.Hide()
-        Dim ussd As New ucSelectSeries(mfrmParent, mPrefs, selectedCategory, mRoutesHT, selectedFreqObj, selectedDataTypes, mFilterValuesByFacetIdHT, mRouteFilters)
+        Dim seriesPanel As New ucSelectSeries(mfrmParent, mPrefs, selectedCategory, mRoutesHT, selectedFreqObj, selectedDataTypes, mFilterValuesByFacetIdHT, mRouteFilters)
 
 
         Dim panel As Panel = TryCast(FindControlRecursive(mfrmParent, "Panel2"), Panel)
-        panel.Controls.Add(ussd)
-        ussd.Dock = DockStyle.Fill
+        panel.Controls.Add(seriesPanel)
+        seriesPanel.Dock = DockStyle.Fill
 
     End Sub
 
