@@ -67,14 +67,14 @@ Public Class ucSelectSeries
     Private Sub LoadGrid()
         Dim routesSplit() As String
 
-        Dim c2 As List(Of String) = New List(Of String)
-        Dim datatypeitems As String
+        Dim datatypeIds As List(Of String) = New List(Of String)
+        Dim routesJoined As String
         Dim chararr() As String = {"!"}
         ' Route ids arrive joined by " -> "; they are turned into "!" so the split works on one
         ' character, for example "elec -> retail" gives {"elec", "retail"}.
-        datatypeitems = mRoutesSelected.Replace(" -> ", "!")
+        routesJoined = mRoutesSelected.Replace(" -> ", "!")
 
-        routesSplit = datatypeitems.Split(chararr, StringSplitOptions.RemoveEmptyEntries)
+        routesSplit = routesJoined.Split(chararr, StringSplitOptions.RemoveEmptyEntries)
 
         Dim firstRow As Boolean = True
 
@@ -98,7 +98,7 @@ Public Class ucSelectSeries
         For Each item In mDatatypeitems
             Dim resultstr As String
             resultstr = "data[]=" + item
-            c2.Add(item)
+            datatypeIds.Add(item)
             datatypeStr += If(firstRow, "", "&") & resultstr
             firstRow = False
         Next
@@ -107,9 +107,9 @@ Public Class ucSelectSeries
         facetStr = ""
         firstRow = True
 
-        Dim de2 As IDictionaryEnumerator = mFacetValuesHT.GetEnumerator()
-        While de2.MoveNext()
-            Dim de As DictionaryEntry = CType(de2.Current, DictionaryEntry)
+        Dim facetEnumerator As IDictionaryEnumerator = mFacetValuesHT.GetEnumerator()
+        While facetEnumerator.MoveNext()
+            Dim de As DictionaryEntry = CType(facetEnumerator.Current, DictionaryEntry)
 
             Dim filterId As String = CStr(de.Key)
             Dim filterValues As List(Of String) = CType(de.Value, List(Of String))
@@ -140,7 +140,7 @@ Public Class ucSelectSeries
 
         If parser.FetchUrl(url, data, True) Then
             Dim total As Integer = 0
-            Dim dt As DataTable = parser.ParseRouteMetadata(data, mFreqobj, c2, total)
+            Dim dt As DataTable = parser.ParseRouteMetadata(data, mFreqobj, datatypeIds, total)
 
             Dim dataView As New DataView(dt)
             ' ToTable(True) keeps only rows that differ in some column, so repeated metadata rows
@@ -187,9 +187,9 @@ Public Class ucSelectSeries
     Private Sub BackToSelectRoutesDialog()
         Me.Hide()
         ' If the route panel is not found, this control stays hidden and nothing else is shown.
-        Dim ucSeries As ucSelectRoutes = TryCast(ucSelectRoutes.FindControlRecursive(mfrmParent, "ucSelectRoutes"), ucSelectRoutes)
-        If ucSeries IsNot Nothing Then
-            ucSeries.Show()
+        Dim ucRoutes As ucSelectRoutes = TryCast(ucSelectRoutes.FindControlRecursive(mfrmParent, "ucSelectRoutes"), ucSelectRoutes)
+        If ucRoutes IsNot Nothing Then
+            ucRoutes.Show()
         End If
     End Sub
 
@@ -221,8 +221,6 @@ Public Class ucSelectSeries
                 End If
                 sinfo.description = ""
                 Dim colIndex As Integer = 0
-                Dim retstr As String
-                retstr = selectstring
 
                 Dim filterList As New List(Of String)
                 For Each col As DataGridViewCell In row.Cells
@@ -243,7 +241,7 @@ Public Class ucSelectSeries
                 Dim serieskey As String
 
                 Dim datatype As String = SeriesGridView.Rows(row.Index).Cells("DataType").Value
-                serieskey = retstr & "__" & String.Join("_", filterList.ToArray) & "." & datatype & "." & sinfo.freq
+                serieskey = selectstring & "__" & String.Join("_", filterList.ToArray) & "." & datatype & "." & sinfo.freq
 
                 ' Hashtable.Add throws on a duplicate key, so two selected rows must never build
                 ' the same key.
@@ -339,11 +337,11 @@ Public Class ucSelectSeries
                     Dim data As Object = .SendMessage(msg, Nothing)
                     If data IsNot Nothing Then
                         Dim buffer As Byte() = CType(data, Byte())
-                        Dim do1 As New System.Windows.Forms.DataObject()
+                        Dim dragData As New System.Windows.Forms.DataObject()
                         ' The drop target reads the bytes under the format name
                         ' "EViewsEdxBrowserSelection".
-                        do1.SetData("EViewsEdxBrowserSelection", New MemoryStream(buffer))
-                        SeriesGridView.DoDragDrop(do1, DragDropEffects.Copy)
+                        dragData.SetData("EViewsEdxBrowserSelection", New MemoryStream(buffer))
+                        SeriesGridView.DoDragDrop(dragData, DragDropEffects.Copy)
                     End If
                 End If
             End With
