@@ -49,8 +49,7 @@ Public Class SelectFiltersByFacet
         Application.DoEvents()
         ' If the fetch fails, the list stays empty and the cursor is still reset.
         If parser.FetchUrl(url, buf, True) Then
-            Dim facets = New List(Of facetItem)
-            facets = parser.ParseFacetInformation(buf)
+            Dim facets = parser.ParseFacetInformation(buf)
             For Each fitem In facets
 
                 If Not mfacetvaluesPreviousSelected Is Nothing Then

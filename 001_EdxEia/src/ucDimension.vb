@@ -29,7 +29,7 @@ Public Class ucDimension
 
         'This code fills the list of values in the dimension
         For Each dVal As facetItem In mDimensionValuesList
-            Dim sText As String = dVal.id.ToString & " - " & dVal.name
+            Dim sText As String = dVal.id & " - " & dVal.name
 
             DimensionCheckedCombobox.CheckedComboboxItems.Add(sText)
 
@@ -50,7 +50,7 @@ Public Class ucDimension
         Dim g As Graphics = senderComboBox.CreateGraphics()
         Dim Font As Font = senderComboBox.Font
 
-        For Each s As String In CType(sender, CheckedCombobox).Items
+        For Each s As String In senderComboBox.Items
             Dim newWidth As Integer
             newWidth = CInt(g.MeasureString(s, Font).Width)
             If tWidth < newWidth Then
@@ -67,7 +67,7 @@ Public Class ucDimension
     Private Sub DimensionCheckedCombobox_TextChanged(sender As Object, e As EventArgs) Handles DimensionCheckedCombobox.TextChanged
         ' Fires on every text change and reports all checked codes, so an empty array means
         ' nothing is checked.
-        Dim dimValues() As String = DimensionCheckedCombobox.CheckedItems.Cast(Of String).ToArray()
+        Dim dimValues() As String = DimensionCheckedCombobox.CheckedItems.ToArray()
         Dim dimLabel As String = DimensionLabel.Text
 
         Dim valids As New List(Of String)
