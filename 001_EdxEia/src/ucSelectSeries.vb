@@ -206,8 +206,8 @@ Public Class ucSelectSeries
 
         ' Spaces are removed after the arrow replacement, so "elec -> retail" becomes
         ' "elec!retail".
-        Dim selectstring As String = mRoutesSelected.Replace("->", "!")   ' new
-        selectstring = selectstring.Replace(" ", "") ' new
+        Dim selectstring As String = mRoutesSelected.Replace("->", "!")
+        selectstring = selectstring.Replace(" ", "")
 
         If SeriesGridView.SelectedRows.Count > 0 Then
             For Each row As DataGridViewRow In SeriesGridView.SelectedRows
