@@ -176,6 +176,7 @@ Public Class defaultFieldsDialog
                 Next
             End If
         End If
+        fb.Dispose()
     End Sub
 
     Private Sub removeButton_Click(sender As Object, e As EventArgs) Handles removeButton.Click
