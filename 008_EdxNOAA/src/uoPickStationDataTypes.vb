@@ -292,10 +292,7 @@ Public Class uoPickStationDataTypes
         ' leads to one recount in RestoreSelectAllCB.
         Timer2.Enabled = True
         ' A committed tick reaches the full table too; under Mono CellMouseUp comes before the toggle.
-        If e.ColumnIndex = 0 AndAlso e.RowIndex > -1 Then
-            Dim row As DataRow = stationsDataTable.Rows.Find(New Object() {StationsDataGridView.Rows(e.RowIndex).Cells(1).Value, StationsDataGridView.Rows(e.RowIndex).Cells(4).Value})
-            If row IsNot Nothing Then row.Item("MyCheck") = StationsDataGridView.Rows(e.RowIndex).Cells(0).Value
-        End If
+        If e.ColumnIndex = 0 AndAlso e.RowIndex > -1 Then CopyTickToTable(e.RowIndex)
     End Sub
 
 
@@ -806,18 +803,19 @@ Public Class uoPickStationDataTypes
     Private Sub StationsDataGridView_CellMouseUp(sender As Object, e As DataGridViewCellMouseEventArgs) Handles StationsDataGridView.CellMouseUp
         ' Toggle checkbox on click if click on a checkbox cell
         If e.Button = MouseButtons.Left AndAlso e.ColumnIndex = 0 AndAlso e.RowIndex > -1 Then
-            ' Need to update the stationsDataTable because it is updated when grid is sorted, 
-            ' but grid is not updated when stationsDataTable is sorted (??)
-            Dim isChecked As Boolean = StationsDataGridView.Rows(e.RowIndex).Cells(0).Value
-            Dim station As String = StationsDataGridView.Rows(e.RowIndex).Cells(1).Value
+            CopyTickToTable(e.RowIndex)
+        End If
+    End Sub
+    Private Sub CopyTickToTable(rowIndex As Integer)
+        ' Need to update the stationsDataTable because it is updated when grid is sorted, 
+        ' but grid is not updated when stationsDataTable is sorted (??)
+        Dim isChecked As Boolean = StationsDataGridView.Rows(rowIndex).Cells(0).Value
+        Dim station As String = StationsDataGridView.Rows(rowIndex).Cells(1).Value
 
-            Dim dtype As String = StationsDataGridView.Rows(e.RowIndex).Cells(4).Value
-            Dim row As DataRow = stationsDataTable.Rows.Find(New Object() {station, dtype})
-            If Not row Is Nothing Then
-                row.Item("MyCheck") = isChecked
-            End If
-
-
+        Dim dtype As String = StationsDataGridView.Rows(rowIndex).Cells(4).Value
+        Dim row As DataRow = stationsDataTable.Rows.Find(New Object() {station, dtype})
+        If Not row Is Nothing Then
+            row.Item("MyCheck") = isChecked
         End If
     End Sub
 End Class
